@@ -1,0 +1,868 @@
+Public NotInheritable Class Doom3Protocol : Inherits GameProtocol
+    Sub New(ByVal s As clsServer)
+        MyBase.New(s)
+        QueryString.Add("ÿÿgetInfo" & Chr(0) & Chr(0) & Chr(0) & Chr(0) & Chr(0))
+    End Sub
+    Public Overrides Sub Query()
+        Dim i, cLoop As Integer
+        SyncLock sserver
+            ' The first reply that yields text updates the server and leaves, which also releases
+            ' the lock. After QueryRetry failed attempts, or none when QueryRetry is 0 or less, a
+            ' timeout is raised.
+            For i = 1 To Settings.QueryRetry
+                If SendQuery() Then
+                    sOutString = EnumPackets()
+                    If Not IsNothing(sOutString) Then
+                        ' Replacing one character with one character keeps the length, so the
+                        ' Chr(1) position found in the raw reply still holds after nulls become
+                        ' "\". With no Chr(1), the reply keeps its nulls.
+                        cLoop = InStr(sOutString, Chr(1))
+                        If cLoop > 0 Then
+                            sOutString = Mid(Replace(sOutString, Chr(0), "\"), cLoop + 1)
+                        End If
+                        GetVitals()
+                        GetPlayers()
+                        WriteLog()
+                        RaiseUpdate()
+                        Exit Sub
+                    End If
+                End If
+            Next
+            RaiseTimeout()
+        End SyncLock
+    End Sub
+
+    Protected Overrides Sub GetVitals()
+        Dim lstRules() As String
+        lstRules = Split(sOutString, "\")
+        Server.ServerName = FindKey(lstRules, "si_name")
+        Server.Map = FindKey(lstRules, "si_map")
+        ' A missing si_maxPlayers key reads as "0".
+        Server.MaxPlayers = FindKey(lstRules, "si_maxPlayers", "0")
+        Server.Players = 0
+        Server.SettingList = lstRules
+        MyBase.GetVitals()
+    End Sub
+
+    Protected Overrides Sub GetPlayers()
+        Dim lstID As Integer
+        Dim aChar As Integer, aChar2 As Integer
+        Dim wFriend As clsFriend
+        Dim friendcount As Integer
+        Dim bFriend As Boolean
+        Dim playercount As Integer
+        Dim sName, sPing, sClan As String
+        Dim aPlayer As clsPlayer
+
+        Dim rawName As String
+        Dim dataDir As String
+        Dim pos As Integer
+
+        Server.PlayerList = Nothing
+        Server.PlayerList = New Collection
+
+        ' Nulls were rewritten to "\" in Query, so three in a row end the rule list. The player
+        ' block starts at the third one, which also acts as the first record's leading separator.
+        lstID = InStr(sOutString, Chr(92) & Chr(92) & Chr(92))
+        If lstID <= 0 Then Exit Sub
+        rawName = Mid(sOutString, lstID + 2)
+
+        dataDir = "0"
+
+        'loop thorugh until no more "\" are found (end of packet reached)
+        pos = 0
+        ' Each record is an 8-character header that starts at the previous name's terminator,
+        ' followed by the name up to the next "\". The first pass skips characters 1-8 and reads
+        ' the name from character 9.
+        While pos < (rawName.Length)
+            pos += 8
+            lstID = InStr(pos + 1, rawName, Chr(92))
+
+            If lstID <= 0 Then Exit While
+
+            sName = Mid(rawName, pos + 1, lstID - pos - 1)
+
+            ' The ping is two bytes, low byte first, in header characters 3 and 4. For example,
+            ' codes 44 and 1 give 1*256+44 = 300. A high byte that was null now reads as "\", so
+            ' it is reset to zero.
+            aChar = Asc(Mid(rawName, pos - 5, 1))
+            aChar2 = Asc(Mid(rawName, pos - 4, 1))
+            If ChrW(aChar2) = "\" Then aChar2 = 0
+
+            sPing = aChar2 * 256 + aChar
+
+            wFriend = IsFriend(sName)
+            If Not IsNothing(wFriend) Then
+                friendcount += 1
+                bFriend = True
+            Else
+                bFriend = False
+            End If
+
+            playercount += 1
+
+            ' A zero ping counts as a bot. Such players are left out only when NoBots is set, but
+            ' they still advance friendcount and playercount, so player numbers can have gaps.
+            If CInt(sPing) > 0 Or Not Server.NoBots Then
+                aPlayer = New clsPlayer(playercount, sName, sPing, dataDir, bFriend, wFriend)
+                Server.PlayerList.Add(aPlayer)
+            End If
+
+            ' The next header begins at this name's terminator.
+            pos = lstID - 1
+            'loop until we get to the very end of string
+            If pos >= rawName.Length Then Exit While
+        End While
+
+
+        ' Players is the number actually listed, after bots are filtered out.
+        Server.Players = Server.PlayerList.Count
+        Server.Friends = friendcount
+
+    End Sub
+
+
+End Class
+
+
+Public NotInheritable Class Quake4Protocol : Inherits GameProtocol
+    Sub New(ByVal s As clsServer)
+        MyBase.New(s)
+        QueryString.Add("ÿÿgetInfo" & Chr(0) & Chr(0) & Chr(0) & Chr(0) & Chr(0))
+    End Sub
+    ''' <summary>
+    ''' Joins every stored packet in collection order with no separator. The Collection is 1-based.
+    ''' </summary>
+    Protected Overrides Function EnumPackets() As String
+        Dim sData As New System.Text.StringBuilder
+        Dim i As Integer
+        For i = 1 To PACKET.Count
+            sData.Append(PACKET.Item(i))
+        Next
+        Return sData.ToString
+    End Function
+    Public Overrides Sub Query()
+        Dim i As Integer
+        SyncLock sserver
+            For i = 1 To Settings.QueryRetry
+                If SendQuery() Then
+                    sOutString = EnumPackets()
+                    If Not IsNothing(sOutString) Then
+                        GetVitals()
+                        GetPlayers()
+                        WriteLog()
+                        RaiseUpdate()
+                        Exit Sub
+                    End If
+                End If
+            Next
+            RaiseTimeout()
+        End SyncLock
+    End Sub
+
+    Protected Overrides Sub GetVitals()
+        Dim lcIndex1, lcIndex2 As Integer
+        Dim destStr As String
+
+        ' The rule block lies between the first null-2-null marker and the next triple null. For
+        ' example, a marker at 10 and an end at 50 give Mid(s, 13, 37).
+        lcIndex1 = InStr(sOutString, Chr(0) & Chr(2) & Chr(0))
+        lcIndex2 = InStr(lcIndex1, sOutString, Chr(0) & Chr(0) & Chr(0))
+        If lcIndex1 > 0 And lcIndex2 > 0 Then
+            destStr = Mid(sOutString, (lcIndex1 + 3), (lcIndex2 - lcIndex1 - 3))
+        End If
+
+        Dim lstRules() As String
+        lstRules = Split(destStr, Chr(0))
+
+        Server.ServerName = StripCodes(FindKey(lstRules, "si_name"), "^")
+        Server.Map = FindKey(lstRules, "si_map")
+        Server.MaxPlayers = FindKey(lstRules, "si_maxplayers", "0")
+        Server.SettingList = lstRules
+        MyBase.GetVitals()
+
+    End Sub
+
+    Protected Overrides Sub GetPlayers()
+        Dim lstID As Integer
+        Dim wFriend As clsFriend
+        Dim friendcount As Integer
+        Dim bFriend As Boolean
+        Dim playercount As Integer
+        Dim sName, sPing, sClan As String
+        Dim aPlayer As clsPlayer
+
+        Server.PlayerList = Nothing
+        Server.PlayerList = New Collection
+
+        ' The search starts at position 32, so a triple null in the first 31 characters is
+        ' ignored. Player records begin right after the one found.
+        lstID = InStr(32, sOutString, Chr(0) & Chr(0) & Chr(0))
+        If lstID <= 0 Then Exit Sub
+
+        Dim rawName As String
+
+        rawName = Mid(sOutString, (lstID + 3))
+
+        Dim tagStore As New clsStringProcessor(rawName)
+        Dim tmpID As String
+        Dim dataDir As String
+        playercount = 0
+        ' The reads must follow the record layout in this order: short ID, one skipped byte,
+        ' integer, name, clan. The loop always reads at least one record and stops only at EOF
+        ' after a whole record.
+        Do
+            tmpID = tagStore.ReadShort.ToString
+            tagStore.ReadByte()
+            dataDir = tagStore.ReadInt.ToString
+            sName = tagStore.ReadString
+            sClan = tagStore.ReadString
+            sPing = "0"
+
+            wFriend = IsFriend(sName)
+            If Not IsNothing(wFriend) Then
+                friendcount += 1
+                bFriend = True
+            Else
+                bFriend = False
+            End If
+
+            playercount += 1
+
+            ' Records with an empty name still advance playercount but are not listed.
+            If sName <> "" Then
+                aPlayer = New clsPlayer(playercount, sName, tmpID, sPing, bFriend, wFriend)
+                Server.PlayerList.Add(aPlayer)
+            End If
+            If tagStore.EOF Then Exit Do
+        Loop
+
+        Server.Players = Server.PlayerList.Count
+        Server.Friends = friendcount
+    End Sub
+
+
+End Class
+
+
+Public NotInheritable Class MOHProtocol : Inherits GameProtocol
+    Sub New(ByVal s As clsServer)
+        MyBase.New(s)
+        QueryString.Add("ÿÿÿÿ" & Chr(&H2) & "getstatus" & Chr(10) & Chr(0))
+    End Sub
+    Public Overrides Sub Query()
+        Dim i As Integer
+        SyncLock sserver
+            For i = 1 To Settings.QueryRetry
+                If SendQuery() Then
+                    sOutString = EnumPackets()
+                    If Not IsNothing(sOutString) Then
+                        'trim off the trailing stuff
+                        sOutString = Mid(sOutString, 10)
+                        GetVitals()
+                        GetPlayers()
+                        WriteLog()
+                        RaiseUpdate()
+                        Exit Sub
+                    End If
+                End If
+            Next
+            RaiseTimeout()
+        End SyncLock
+    End Sub
+
+    Protected Overrides Sub GetVitals()
+        Dim lstRules() As String
+        lstRules = Split(sOutString, "\")
+        Server.ServerName = FindKey(lstRules, "sv_hostname")
+        Server.Map = FindKey(lstRules, "mapname")
+        Server.MaxPlayers = FindKey(lstRules, "sv_maxclients")
+        Server.Players = 0
+        Server.SettingList = lstRules
+        MyBase.GetVitals()
+    End Sub
+
+    Protected Overrides Sub GetPlayers()
+        Dim lstID As Integer
+        Dim wFriend As clsFriend
+        Dim friendcount As Integer
+        Dim bFriend As Boolean
+        Dim playercount As Integer
+        Dim sName, sPing, sClan As String
+        Dim aPlayer As clsPlayer
+
+        Server.PlayerList = New Collection
+        Dim bigAssString As String
+        ' The last "\" field holds the final rule's value followed by the player lines, separated
+        ' by line feeds. GetVitals must run first to fill SettingList.
+        bigAssString = Server.SettingList(Server.SettingList.Length - 1)
+        If bigAssString.Length = 0 Then Exit Sub
+
+        Dim arString() As String
+        Dim i As Integer
+        Dim dataDir As String
+
+        arString = Split(bigAssString, vbLf)
+        ' The setting keeps only the value before the first line feed. For example, "30" & vbLf &
+        ' "12 ""Bob""" leaves "30".
+        Server.SettingList(Server.SettingList.Length - 1) = arString(0)
+        Dim bigAssString2 As String
+
+        For i = 1 To arString.Length - 1
+            ' A player line is a number, a space and the quoted name. The first line with no
+            ' space, such as the empty text after a final line feed, ends the list.
+            lstID = InStr(arString(i), " ")
+            If lstID <= 0 Then Exit For
+
+            bigAssString = Mid(arString(i), 1, lstID - 1)
+            bigAssString2 = Replace(Mid(arString(i), (lstID + 1)), """", "")
+            sName = bigAssString2
+            sPing = bigAssString
+            wFriend = IsFriend(sName)
+            If Not IsNothing(wFriend) Then
+                friendcount += 1
+                bFriend = True
+            Else
+                bFriend = False
+            End If
+
+            If CInt(sPing) > 0 Or Not Server.NoBots Then
+                ' The player number is the line index, so skipped bots leave gaps.
+                aPlayer = New clsPlayer(i, sName, sPing, dataDir, bFriend, wFriend)
+                Server.PlayerList.Add(aPlayer)
+            End If
+
+        Next
+        Server.Players = Server.PlayerList.Count
+        Server.Friends = friendcount
+    End Sub
+
+End Class
+
+Public NotInheritable Class RVSProtocol : Inherits GameProtocol
+
+    Sub New(ByVal s As clsServer)
+        MyBase.New(s)
+        QueryString.Add("REPORT")
+        If s.QueryPort = 0 Then
+            ' With no query port set, the query goes to the game port plus 1000, so 7777 gives
+            ' 8777.
+            RemotePort = s.GamePort + 1000
+        Else
+            RemotePort = s.QueryPort
+        End If
+    End Sub
+    Public Overrides Sub Query()
+        Dim i As Integer
+        SyncLock sserver
+            For i = 1 To Settings.QueryRetry
+                If SendQuery() Then
+                    sOutString = EnumPackets()
+                    If Not IsNothing(sOutString) Then
+                        GetVitals()
+                        GetPlayers()
+                        ' This GetVitals does not set SettingList, so GetSettings supplies it
+                        ' afterwards.
+                        GetSettings()
+                        WriteLog()
+                        RaiseUpdate()
+                        Exit Sub
+                    End If
+                End If
+            Next
+            'try this before timing the server out
+            PACKET = Nothing
+            RaiseTimeout()
+        End SyncLock
+    End Sub
+    Protected Overrides Sub GetPlayers()
+        Dim lstID As Integer
+        Dim wFriend As clsFriend
+        Dim friendcount As Integer
+        Dim bFriend As Boolean
+        Dim playercount As Integer
+        Dim sName, sTemp As String
+        Dim sPing, sClan As String
+        Dim aPlayer As clsPlayer
+        Dim temp() As String
+
+        Dim lstPlayers(), lstPings(), lstClans() As String
+
+        Server.PlayerList = New Collection
+
+        'get the player names
+        temp = Split(sOutString, "¶")
+        lstPlayers = Split(Mid(temp(8), 2), "/")
+        lstPings = Split(Mid(temp(10), 2), "/")
+        lstClans = Split(Mid(temp(11), 2), "/")
+        For lstID = 1 To UBound(lstPlayers)
+            sName = lstPlayers(lstID)
+            sPing = lstPings(lstID)
+            sClan = lstClans(lstID)
+            wFriend = IsFriend(sName)
+            If Not IsNothing(wFriend) Then
+                friendcount += 1
+                bFriend = True
+            Else
+                bFriend = False
+            End If
+            If CInt(sPing) > 0 Or Not Server.NoBots Then
+                aPlayer = New clsPlayer(lstID, sName, sPing, sClan, bFriend, wFriend)
+                Server.PlayerList.Add(aPlayer)
+            End If
+        Next
+        Server.Players = Server.PlayerList.Count
+        Server.Friends = friendcount
+    End Sub
+
+    Protected Overrides Sub GetVitals()
+        Dim temp() As String
+        temp = Split(sOutString, "¶")
+        Server.ServerName = RVSData(temp(3))
+        Server.Map = RVSData(temp(2))
+        Server.MaxPlayers = RVSData(temp(5))
+        ' This count comes from the reply field; GetPlayers then replaces it with the count of the
+        ' filtered list.
+        Server.Players = RVSData(temp(14))
+        MyBase.GetVitals()
+    End Sub
+
+    ''' <summary>
+    ''' Returns the text after the first space, so "X My Server" gives "My Server". InStr returns 0
+    ''' when there is no space, so the whole string comes back.
+    ''' </summary>
+    Private Function RVSData(ByVal s As String) As String
+        Dim s2 As String
+        Dim i As Integer
+        i = InStr(1, s, " ")
+        If i = -1 Then i = 1
+        s2 = Mid(s, i + 1)
+        Return s2
+    End Function
+
+    Private Sub GetSettings()
+        Dim i As Integer
+        Dim temp() As String
+        Dim scount As Integer
+        temp = Split(sOutString, "¶")
+        ' Slot 0 stays empty. Keys go in odd slots, and each value goes in the slot after its key.
+        Dim lstRules(UBound(temp) * 2) As String
+        scount = 1
+        For i = 0 To temp.Length - 1
+            ' Only fields whose second character is "1" and third is a space are kept. For
+            ' example, "A1 text" becomes key "A1" and value "text".
+            If Mid(temp(i), 2, 2).EndsWith("1 ") Then
+                lstRules(scount) = Mid(temp(i), 1, 2)
+                lstRules(scount + 1) = Mid(temp(i), 4)
+                scount = scount + 2
+            End If
+        Next
+        Server.SettingList = lstRules
+    End Sub
+End Class
+
+Public NotInheritable Class HalfLifeProtocol : Inherits GameProtocol
+
+    Sub New(ByVal s As clsServer)
+        MyBase.New(s)
+        QueryString.Add("ÿÿÿÿinfostring" & Chr(10))
+        QueryString.Add("ÿÿÿÿplayers" & Chr(10))
+    End Sub
+    Public Overrides Sub Query()
+        Dim i As Integer
+        SyncLock sserver
+            For i = 1 To Settings.QueryRetry
+                ' Both replies are needed, but their order in PACKET is not fixed, so each parser
+                ' checks packets 1 and 2 by prefix. sOutString is not used.
+                If SendQuery() AndAlso PACKET.Count >= 2 Then
+                    GetVitals()
+                    GetPlayers()
+
+                    WriteLog()
+                    RaiseUpdate()
+                    Exit Sub
+                End If
+            Next
+            RaiseTimeout()
+        End SyncLock
+    End Sub
+
+    Protected Overrides Sub GetPlayers()
+        Dim lstID As Integer
+        Dim wFriend As clsFriend
+        Dim friendcount As Integer
+        Dim bFriend As Boolean
+        Dim playercount As Integer
+        Dim sName, sTemp As String
+        Dim sPing, sClan As String
+        Dim aPlayer As clsPlayer
+
+        Server.PlayerList = New Collection
+        Dim bigAssString As String
+        Dim rawName As String
+        If Left(PACKET.Item(1), 10).StartsWith("ÿÿÿÿD") Then
+            rawName = PACKET.Item(1)
+        ElseIf Left(PACKET.Item(2), 10).StartsWith("ÿÿÿÿD") Then
+            rawName = PACKET.Item(2)
+        Else
+            Exit Sub
+        End If
+
+        ' Past the prefix, each record is one leading character, the name up to a null, and eight
+        ' more characters. sClan takes the code of the first character after the null. For
+        ' example, a null at 6 gives name characters 2-5, sClan from 7, and the next name starting
+        ' at 16.
+        rawName = Mid(rawName, 7)
+
+        Dim lastPos As Integer
+        lastPos = InStr(1, rawName, Chr(0))
+        Dim numPlayers As Integer = 1
+        While lastPos > 0
+            sName = Mid(rawName, numPlayers + 1, (lastPos - numPlayers - 1))
+            sClan = AscW(Mid(rawName, lastPos + 1, 1))
+
+            numPlayers = lastPos + 9
+            lastPos = InStr(numPlayers, rawName, Chr(0))
+
+            wFriend = IsFriend(sName)
+            If Not IsNothing(wFriend) Then
+                friendcount += 1
+                bFriend = True
+            Else
+                bFriend = False
+            End If
+
+            If CInt(sPing) > 0 Or Not Server.NoBots Then
+                aPlayer = New clsPlayer(Server.PlayerList.Count + 1, sName, sPing, sClan, bFriend, wFriend)
+                Server.PlayerList.Add(aPlayer)
+            End If
+        End While
+
+        Server.Players = Server.PlayerList.Count
+        Server.Friends = friendcount
+    End Sub
+
+    Protected Overrides Sub GetVitals()
+        Dim rawName As String
+        If (PACKET.Item(1)).StartsWith("ÿÿÿÿinfostringresponse") Then
+            rawName = PACKET.Item(1)
+        ElseIf (PACKET.Item(2)).StartsWith("ÿÿÿÿinfostringresponse") Then
+            rawName = PACKET.Item(2)
+        Else
+            ' If neither packet matches, no server fields change and MyBase.GetVitals is not
+            ' called.
+            Exit Sub
+        End If
+
+        Dim lstRules() As String
+        ' Skips the 22-character marker and the one character after it.
+        lstRules = Split(Mid(rawName, 24), "\")
+        Server.ServerName = FindKey(lstRules, "hostname")
+        Server.Map = FindKey(lstRules, "map")
+        Server.MaxPlayers = FindKey(lstRules, "max")
+        Server.Players = FindKey(lstRules, "players")
+        Server.SettingList = lstRules
+        MyBase.GetVitals()
+    End Sub
+
+End Class
+
+Public Class HaloProtocol : Inherits GameProtocol
+
+    Sub New(ByVal s As clsServer)
+        MyBase.New(s)
+        'query chr(254) cr(253) 0 "wj" 157(9d) 157(9d) cr(255)x4
+        QueryString.Add("þý" & Chr(0) & "w" & "j" & ChrW(157) & ChrW(157) & "ÿÿÿÿ")
+    End Sub
+    ''' <summary>
+    ''' NotOverridable, so HaloProtocol2 inherits this retry loop unchanged.
+    ''' </summary>
+    Public NotOverridable Overrides Sub Query()
+        Dim i As Integer
+        SyncLock sserver
+            For i = 1 To Settings.QueryRetry
+                If SendQuery() Then
+                    sOutString = EnumPackets()
+
+                    If Not IsNothing(sOutString) Then
+                        ' Drops the first four characters of the reply before splitting on nulls.
+                        sOutString = Mid(sOutString, 5)
+                        GetVitals()
+                        GetPlayers()
+                        RaiseUpdate()
+                        Exit Sub
+                    End If
+                End If
+            Next
+            RaiseTimeout()
+        End SyncLock
+    End Sub
+
+    Protected Overrides Sub GetPlayers()
+        Dim lstID, counter As Integer
+        Dim wFriend As clsFriend
+        Dim friendcount As Integer
+        Dim bFriend As Boolean
+        Dim playercount As Integer
+        Dim sName As String
+        Dim sPing As String
+        Dim sClan As String
+        Dim aPlayer As clsPlayer
+        Dim rawName As String
+
+        Server.PlayerList = New Collection
+        lstID = CInt(FindKey(Server.SettingList, "numplayers"))
+
+        ' The player section is found by the character whose code equals the player count,
+        ' followed by "player_". For example, 5 players gives ChrW(5) & "player_". numplayers
+        ' comes from SettingList, so GetVitals must run first.
+        lstID = InStr(1, sOutString, ChrW(lstID) & "player_")
+        If lstID > 0 Then
+            rawName = Mid(sOutString, lstID)
+        End If
+
+        Dim lstRules() As String
+        lstRules = Split(rawName, Chr(0))
+
+        Dim stopID As Integer
+
+        stopID = UBound(lstRules)
+        ' Records are four null-separated fields wide, with the first name at index 5 and its
+        ' number at index 6. An empty name ends the list.
+        For counter = 5 To stopID Step 4
+            If lstRules(counter) = "" Then Exit For
+            sName = lstRules(counter)
+            sPing = lstRules(counter + 1)
+            ' Non-numeric values become "0" so CInt below does not fail.
+            If Not IsNumeric(sPing) Then
+                sPing = "0"
+            End If
+            wFriend = IsFriend(sName)
+            If Not IsNothing(wFriend) Then
+                friendcount += 1
+                bFriend = True
+            Else
+                bFriend = False
+            End If
+            aPlayer = New clsPlayer(Server.PlayerList.Count + 1, sName, 0, CInt(sPing), bFriend, wFriend)
+            Server.PlayerList.Add(aPlayer)
+        Next
+        Server.Players = Server.PlayerList.Count
+        Server.Friends = friendcount
+    End Sub
+
+    Protected NotOverridable Overrides Sub GetVitals()
+        Dim lstRules() As String
+        lstRules = Split(sOutString, Chr(0))
+
+        Server.ServerName = FindKey(lstRules, "hostname")
+        Server.Map = FindKey(lstRules, "mapname")
+        Server.MaxPlayers = FindKey(lstRules, "maxplayers")
+        Server.Players = FindKey(lstRules, "numplayers")
+        Server.SettingList = lstRules
+        MyBase.GetVitals()
+        ' WriteLog runs here, so in Query it comes before GetPlayers has filled the player list.
+        WriteLog()
+
+    End Sub
+
+End Class
+
+''' <summary>
+''' Uses the same query and vitals as HaloProtocol; only the player record layout differs.
+''' </summary>
+Public NotInheritable Class HaloProtocol2 : Inherits HaloProtocol
+
+    Sub New(ByVal s As clsServer)
+        MyBase.New(s)
+    End Sub
+
+    Protected Overrides Sub GetPlayers()
+        Dim lstID, counter As Integer
+        Dim wFriend As clsFriend
+        Dim friendcount As Integer
+        Dim bFriend As Boolean
+        Dim playercount As Integer
+        Dim sName As String
+        Dim sPing As String
+        Dim sClan As String
+        Dim aPlayer As clsPlayer
+        Dim rawName As String
+
+        Server.PlayerList = New Collection
+        lstID = CInt(FindKey(Server.SettingList, "numplayers"))
+
+        lstID = InStr(1, sOutString, ChrW(lstID) & "player_")
+        If lstID > 0 Then
+            rawName = Mid(sOutString, lstID)
+        End If
+
+        Dim lstRules() As String
+        lstRules = Split(rawName, Chr(0))
+
+        Dim stopID As Integer
+
+        stopID = UBound(lstRules)
+        ' Records are five fields wide, with the first name at index 6. The value after the name
+        ' goes to CInt without a numeric check.
+        For counter = 6 To stopID Step 5
+            If lstRules(counter) = "" Then Exit For
+            sName = lstRules(counter)
+            sPing = lstRules(counter + 1)
+
+            wFriend = IsFriend(sName)
+            If Not IsNothing(wFriend) Then
+                friendcount += 1
+                bFriend = True
+            Else
+                bFriend = False
+            End If
+            aPlayer = New clsPlayer(Server.PlayerList.Count + 1, sName, 0, CInt(sPing), bFriend, wFriend)
+            Server.PlayerList.Add(aPlayer)
+        Next
+        Server.Players = Server.PlayerList.Count
+        Server.Friends = friendcount
+
+    End Sub
+
+End Class
+
+Public NotInheritable Class FCProtocol : Inherits GameProtocol
+
+    Sub New(ByVal s As clsServer)
+        MyBase.New(s)
+        QueryString.Add(Chr(127) & "ÿÿÿrules")
+        QueryString.Add(Chr(127) & "ÿÿÿstatus")
+        QueryString.Add(Chr(127) & "ÿÿÿplayers")
+    End Sub
+    Public Overrides Sub Query()
+        Dim i As Integer
+        SyncLock sserver
+            For i = 1 To Settings.QueryRetry
+                ' All three replies must arrive. Each is identified by its fifth character: "P"
+                ' for players, "S" for status, "R" for rules.
+                If SendQuery() AndAlso PACKET.Count = 3 Then
+                    GetVitals()
+                    GetPlayers()
+                    RaiseUpdate()
+                    Exit Sub
+                End If
+            Next
+            RaiseTimeout()
+        End SyncLock
+    End Sub
+
+    Protected Overrides Sub GetPlayers()
+        Dim i As Integer
+        Dim lstID As Integer
+        Dim wFriend As clsFriend
+        Dim friendcount As Integer
+        Dim bFriend As Boolean
+        Dim playercount As Integer
+        Dim sName, sTemp As String
+        Dim sPing, sClan As String
+        Dim aPlayer As clsPlayer
+        Dim bigAssString As String
+        Dim lstRules() As String
+
+        Server.PlayerList = New Collection
+        'use players response next
+        For i = 1 To PACKET.Count
+            If Mid(PACKET.Item(i), 5, 1) = "P" Then
+                ' Player data starts at character 9 of the players reply.
+                bigAssString = Mid(PACKET.Item(i), 9)
+                Exit For
+            End If
+        Next
+        If Len(bigAssString) = 0 Then Exit Sub
+
+        'start playerdata stuff
+        Dim b, c, d As Integer
+        Dim inName As Boolean
+        inName = False
+
+
+        c = 1
+        ' c marks the start of the current name. At a null outside a name, the text from c is
+        ' taken as the name, and an empty one is skipped.
+        For d = 1 To bigAssString.Length
+            If Mid(bigAssString, d, 1) = Chr(0) Then
+                If Not inName Then
+                    inName = True
+                    sName = Mid(bigAssString, c, d - c)
+                    If sName = "" Then
+                        inName = False
+                        Continue For
+                    End If
+                    ' Step past the name's terminator so the search below finds the following
+                    ' null.
+                    d = d + 1
+                Else
+                    'nothing - don't want the end hit
+                End If
+            End If
+
+            If inName Then
+                ' b is the null after the name's terminator. The clan is the character at b+2, the
+                ' ping is at b+6, and the next name starts at b+14. For example, b = 20 gives the
+                ' clan at 22, the ping at 26 and the next name at 34. The For step then resumes at
+                ' b+15.
+                b = InStr(d, bigAssString, Chr(0))
+
+                sPing = Mid(bigAssString, (b + 6), 1)
+                sClan = Mid(bigAssString, (b + 2), 1)
+                If b > 0 Then
+                    d = b + 14
+                    c = d
+                    inName = False
+                End If
+
+                sName = StripCodes(sName, "$")
+                sPing = AscW(sPing)
+                sClan = AscW(sClan)
+
+                wFriend = IsFriend(sName)
+                If Not IsNothing(wFriend) Then
+                    friendcount += 1
+                    bFriend = True
+                Else
+                    bFriend = False
+                End If
+
+                If CInt(sPing) > 0 Or Not Server.NoBots Then
+                    aPlayer = New clsPlayer(Server.PlayerList.Count + 1, sName, CInt(sPing), CInt(sClan), bFriend, wFriend)
+                    Server.PlayerList.Add(aPlayer)
+                End If
+            End If
+        Next
+        Server.Players = Server.PlayerList.Count
+        Server.Friends = friendcount
+    End Sub
+
+    Protected Overrides Sub GetVitals()
+        Dim vitalString As String
+        Dim lstRules() As String
+
+        For cLoop As Integer = 1 To PACKET.Count
+            vitalString = PACKET.Item(cLoop)
+
+            If Mid(vitalString, 5, 1) = "S" Then
+                lstRules = Split(vitalString, Chr(0))
+                ' The server name is field 4 and the map is field 7 of the null-split status
+                ' reply.
+                Server.ServerName = StripCodes(lstRules(4), "$")
+                Server.Map = StripCodes(lstRules(7), "$")
+            ElseIf Mid(vitalString, 5, 1) = "R" Then
+                ' Rule pairs start at character 7 of the rules reply.
+                lstRules = Split(Mid(vitalString, 7), Chr(0))
+                Server.SettingList = lstRules
+                ' Max players is twice the team limit, so 8 gives 16. A missing key reads as 0.
+                Server.MaxPlayers = CInt(FindKey(lstRules, "gr_maxteamlimit", "0")) * 2
+            End If
+        Next
+        MyBase.GetVitals()
+        WriteLog()
+
+    End Sub
+
+End Class

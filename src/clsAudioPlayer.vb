@@ -1,0 +1,42 @@
+Public NotInheritable Class clsAudioPlayer
+    Private colQueue As New Queue
+    Private LastPlayed As Long
+    Private LastFile As String = "none"
+    Private TH As New Threading.Thread(AddressOf CheckQueue)
+
+    Public Sub QueueSound(ByVal file As String)
+        colQueue.Enqueue(file)
+    End Sub
+    Public Sub CheckQueue()
+        Dim FILE As String
+        Dim sngl As Boolean
+        Do
+            If colQueue.Count > 0 Then
+                FILE = colQueue.Dequeue
+
+
+                If FILE.Equals(LastFile) Then
+                    If Environment.TickCount < (LastPlayed + 10000) Then
+                        sngl = True
+                    End If
+                End If
+
+                If Not sngl Then
+                    If IO.File.Exists(FILE) Then
+                        PlaySoundW(FILE)
+                    End If
+                End If
+                sngl = False
+                LastFile = FILE
+                LastPlayed = Environment.TickCount
+                Threading.Thread.Sleep(200)
+            End If
+            Threading.Thread.Sleep(200)
+        Loop Until bExit
+    End Sub
+
+    Public Sub New()
+        LastPlayed = Environment.TickCount
+        TH.Start()
+    End Sub
+End Class
