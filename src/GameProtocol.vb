@@ -140,6 +140,10 @@ Public Class GameProtocol
 
     Public Overridable Sub Query()
     End Sub
+    ' The protocols' own isFriend Boolean hides modMain.IsFriend, so they ask through Me.
+    Public Function IsFriend(ByVal name As String) As clsFriend
+        Return modMain.IsFriend(name)
+    End Function
     Public Sub WriteLog()
         Dim l As clsLog
         Server.Ping = Me.lPing
@@ -155,7 +159,7 @@ Public Class GameProtocol
 
     End Sub
 #Region " Protected "
-    Protected Function FindKey(ByRef s() As String, ByVal key As String, Optional ByVal def As String = "", Optional ByVal trimChar As String = vbLf, Optional ByVal NoStrip As Boolean = False) As String
+    Friend Function FindKey(ByRef s() As String, ByVal key As String, Optional ByVal def As String = "", Optional ByVal trimChar As String = vbLf, Optional ByVal NoStrip As Boolean = False) As String
         Dim i As Integer
         Dim j As Integer
         For i = 0 To s.Length - 2
@@ -206,6 +210,7 @@ Public Class GameProtocol
                 Server.ServerDetails.UpdateData(True)
             End If
         End SyncLock
+        RaiseEvent TimeOutEvent(Me)
     End Sub
     Protected Sub RaiseUpdate()
         SyncLock Server.LItem
@@ -282,6 +287,7 @@ Public Class GameProtocol
                 End If
             End SyncLock
         End SyncLock
+        RaiseEvent ServerUpdate(Me)
     End Sub
 
 

@@ -41,6 +41,52 @@ Module modMain
         ' Method intentionally left empty.
     End Function
 
+    <DllImport("user32.dll")> _
+    Private Function GetForegroundWindow() As IntPtr
+    End Function
+
+    <DllImport("user32.dll")> _
+    Private Function GetWindowRect(ByVal hWnd As IntPtr, ByRef lpRect As RECT) As Boolean
+    End Function
+
+    Private Structure RECT
+        Dim Left As Integer
+        Dim Top As Integer
+        Dim Right As Integer
+        Dim Bottom As Integer
+    End Structure
+
+    ''' <summary>
+    ''' True when another process runs under this program's process name.
+    ''' </summary>
+    Public Function PreviousInstance() As Boolean
+        Dim CurrentProcess As Process = Process.GetCurrentProcess()
+        Return Process.GetProcessesByName(CurrentProcess.ProcessName).Length > 1
+    End Function
+
+    ''' <summary>
+    ''' Plays a .wav file to its end. A file that cannot be played gives False.
+    ''' </summary>
+    Public Function PlaySoundW(ByVal file As String) As Boolean
+        Try
+            Dim player As New System.Media.SoundPlayer(file)
+            player.PlaySync()
+            Return True
+        Catch ex As Exception
+            Return False
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' True when the foreground window covers the whole screen it is on.
+    ''' </summary>
+    Private Function FullscrenWindowExists() As Boolean
+        Dim hWnd As IntPtr = GetForegroundWindow()
+        Dim r As RECT
+        If hWnd.Equals(IntPtr.Zero) OrElse Not GetWindowRect(hWnd, r) Then Return False
+        Return Rectangle.FromLTRB(r.Left, r.Top, r.Right, r.Bottom).Contains(Screen.FromHandle(hWnd).Bounds)
+    End Function
+
 
 
     ''' <summary>
