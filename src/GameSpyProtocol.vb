@@ -276,7 +276,7 @@ Public NotInheritable Class GameSpyProtocol4 : Inherits GameSpyProtocol
                 If idxEnd = 0 Then
                     nLen = Len(PACKET(Cnt))
                 Else
-                    nLen = idxEnd - idxStart - 2
+                    nLen = idxEnd - idxStart
                 End If
                 If nLen <= 0 Then Exit For
                 'set indents so we know what attr we're dealing with
@@ -324,10 +324,10 @@ Public NotInheritable Class GameSpyProtocol4 : Inherits GameSpyProtocol
                 idxStart = InStr(PACKET(Cnt), "score_" & Chr(0))
                 If idxStart > 0 Then
                     'offset start by attribute name +1
-                    idxStart = idxStart + 9
+                    idxStart = idxStart + 8
                     idxEnd = InStr(idxStart, PACKET(Cnt), Chr(0) & Chr(0))
                     If idxEnd = 0 Then idxEnd = Len(CStr(PACKET(Cnt)))
-                    nLen = idxEnd - idxStart - 2
+                    nLen = idxEnd - idxStart
                     If nLen <= 0 Then Exit For
                     ss = Mid(PACKET(Cnt), idxStart, nLen)
                     sAttr = Split(ss, Chr(0))
@@ -350,10 +350,10 @@ Public NotInheritable Class GameSpyProtocol4 : Inherits GameSpyProtocol
                 idxStart = InStr(PACKET(Cnt), "ping_" & Chr(0))
                 If idxStart > 0 Then
                     'offset start by attribute name +1
-                    idxStart = idxStart + 8
+                    idxStart = idxStart + 7
                     idxEnd = InStr(idxStart, PACKET(Cnt), Chr(0) & Chr(0))
                     If idxEnd = 0 Then idxEnd = Len(CStr(PACKET(Cnt)))
-                    nLen = idxEnd - idxStart - 2
+                    nLen = idxEnd - idxStart
                     If nLen <= 0 Then Exit For
                     ss = Mid(PACKET(Cnt), idxStart, nLen)
                     sAttr = Split(ss, Chr(0))

@@ -14,15 +14,9 @@ Public NotInheritable Class QuakeWorldProtocol : Inherits Quake2Protocol
         'init playerlist
         Server.PlayerList = New Collection
 
-        'this server protocol has an extra line where the vitals are appended to
-        'the usual playerslist, get it here and cut it off
+        'the player lines follow the last setting's value, as in quake 2
         sLastLine = Server.SettingList(Server.SettingList.Length - 1)
         If Len(sLastLine) = 0 Then Exit Sub
-        idx = InStr(10, sOutString, vbLf)
-        If idx > 0 Then
-            sLastLine = Mid(sOutString, idx + 1)
-            If sLastLine.Length = 0 Then Exit Sub
-        End If
         Fields = Split(sLastLine, vbLf)
 
         'script reaches into oOldSettings therefore reindex our reference here

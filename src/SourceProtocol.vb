@@ -107,6 +107,7 @@ Public NotInheritable Class SourceProtocol
 
             oDiscard = s.ReadInt
 
+            f = Me.IsFriend(sPlayerName)
             If Not IsNothing(f) Then
                 iFriends = iFriends + 1
                 isFriend = True

@@ -133,6 +133,7 @@ Public NotInheritable Class TSProtocol
         'We'll just pick up the
         'actual count of the playerlist collection.
         Server.Players = Server.PlayerList.Count
+        Server.Friends = iFriends
 
     End Sub
 

@@ -126,6 +126,7 @@ Public NotInheritable Class VentProtocol
             iPos1 = InStr(iPos1 + 1, s, "CLIENT:")
 
         End While
+        Server.Friends = iFriends
 
     End Sub
 

@@ -1,0 +1,131 @@
+Imports System.Reflection
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' What the tests share: the program's start as Main does it up to the windows (through its own
+''' private routines), a main window that is never shown, to which servers are added as frmMain adds
+''' them, and ways to wait for threads and to answer dialogs.
+''' </summary>
+Friend Module Helpers
+    Friend Main As frmMain
+    Private Started As Boolean
+
+    Friend Sub Init()
+        If Started Then Exit Sub
+        Started = True
+        APPNAME = "MireRen Tests"
+        Settings.MsgHistory = New Collection
+        CallPrivate("InitGames")
+        CallPrivate("LoadSettings")
+        Games.AddGame("Test Source Game", 27015, clsGame.EnumEngine.Source, 0, "css", False)
+        Settings.QueryRetry = 1
+        Main = New frmMain
+    End Sub
+
+    Friend Sub CallPrivate(ByVal Name As String)
+        GetType(frmMain).Assembly.GetType("MireRen.modMain").GetMethod(Name, BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, Nothing)
+    End Sub
+
+    Friend Function FreePort() As Integer
+        Dim l As New TcpListener(IPAddress.Loopback, 0)
+        l.Start()
+        FreePort = CType(l.LocalEndpoint, IPEndPoint).Port
+        l.Stop()
+    End Function
+
+    ''' <summary>
+    ''' A server of that game at 127.0.0.1:port, given its row and protocol by frmMain.
+    ''' </summary>
+    Friend Function NewServer(ByVal GameName As String, ByVal Port As Integer) As clsServer
+        Dim s As New clsServer
+        s.GameName = GameName
+        s.Address = "127.0.0.1"
+        s.GamePort = Port
+        s.QueryPort = Port
+        Main.AddServer(s)
+        Return s
+    End Function
+
+    Friend Function State(ByVal ParamArray Players() As String) As ServerState
+        Dim st As New ServerState
+        st.Name = "Test Server"
+        st.Map = "dm6"
+        st.MaxPlayers = 16
+        For Each p As String In Players
+            st.Players.Add(New StubPlayer(p, 10 + st.Players.Count, 50 + st.Players.Count))
+        Next
+        Return st
+    End Function
+
+    Friend Function AddFriend(ByVal Name As String, Optional ByVal PartialMatch As Boolean = False, Optional ByVal CaseSensitive As Boolean = False) As clsFriend
+        Dim f As New clsFriend
+        f.FriendName = Name
+        f.PartialMatch = PartialMatch
+        f.CaseSensitive = CaseSensitive
+        Settings.Friends.Add(f)
+        Return f
+    End Function
+
+    Friend Function WaitFor(ByVal Condition As Func(Of Boolean), Optional ByVal Seconds As Integer = 10) As Boolean
+        Dim Until As Date = Now.AddSeconds(Seconds)
+        Do Until Condition()
+            If Now > Until Then Return False
+            Thread.Sleep(50)
+        Loop
+        Return True
+    End Function
+
+    Friend Function OpenForm(Of T As Form)() As T
+        For Each f As Form In Application.OpenForms
+            If TypeOf f Is T Then Return CType(f, T)
+        Next
+        Return Nothing
+    End Function
+
+    ''' <summary>
+    ''' Waits on another thread for a window of type T to open, then clicks the button that Pick
+    ''' chooses on it.
+    ''' </summary>
+    Friend Sub Answer(Of T As Form)(ByVal Pick As Func(Of T, Button))
+        Dim th As New Thread(Sub()
+                                 Dim f As T = Nothing
+                                 If WaitFor(Function() Not OpenForm(Of T)() Is Nothing) Then
+                                     f = OpenForm(Of T)()
+                                     f.Invoke(Sub() Pick(f).PerformClick())
+                                 End If
+                             End Sub)
+        th.IsBackground = True
+        th.Start()
+    End Sub
+
+    ''' <summary>
+    ''' Closes the message boxes that the code under test shows, and counts them.
+    ''' </summary>
+    Friend Class MessageBoxCloser
+        Implements IDisposable
+        Friend Count As Integer
+        Private Running As Boolean = True
+
+        Friend Sub New()
+            Dim th As New Thread(Sub()
+                                     Do While Running
+                                         For Each f As Form In Application.OpenForms
+                                             If f.GetType.Name.Contains("MessageBox") Then
+                                                 Count += 1
+                                                 f.Invoke(Sub() f.Close())
+                                                 Exit For
+                                             End If
+                                         Next
+                                         Thread.Sleep(50)
+                                     Loop
+                                 End Sub)
+            th.IsBackground = True
+            th.Start()
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            Running = False
+        End Sub
+    End Class
+End Module
