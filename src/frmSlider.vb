@@ -17,14 +17,18 @@ Partial Public Class frmSlider
 
 #End Region
 
+    Private Slot As Integer
+
     Public Sub Init(ByVal title As String, ByVal text As String, ByVal server As clsServer, ByVal slot As Integer)
-        Dim wa As Rectangle = Screen.PrimaryScreen.WorkingArea
         lblTitle.Text = title
         lblText.Text = text
-        Me.Location = New Point(wa.Right - Me.Width, wa.Bottom - Me.Height * slot)
+        Me.Slot = slot
     End Sub
 
     Private Sub frmSlider_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        ' Placed once the form has its final size.
+        Dim wa As Rectangle = Screen.PrimaryScreen.WorkingArea
+        Me.Location = New Point(wa.Right - Me.Width, wa.Bottom - Me.Height * Slot)
         tmrClose.Start()
     End Sub
 

@@ -128,4 +128,64 @@ Friend Module Helpers
             Running = False
         End Sub
     End Class
+
+    ''' <summary>
+    ''' A small SMTP listener on 127.0.0.1 port 25, where the program sends its mail; it keeps the
+    ''' text of each message.
+    ''' </summary>
+    Friend Class SmtpListener
+        Implements IDisposable
+        Friend Messages As New List(Of String)
+        Private Listener As New TcpListener(IPAddress.Loopback, 25)
+
+        Friend Sub New()
+            Listener.Start()
+            Dim th As New Thread(AddressOf Accept)
+            th.IsBackground = True
+            th.Start()
+        End Sub
+
+        Private Sub Accept()
+            Dim Client As TcpClient
+            Dim Line As String
+            Dim Text As String
+            Try
+                Do
+                    Client = Listener.AcceptTcpClient
+                    Dim Reader As New IO.StreamReader(Client.GetStream)
+                    Dim Writer As New IO.StreamWriter(Client.GetStream)
+                    Writer.NewLine = vbCrLf
+                    Writer.AutoFlush = True
+                    Writer.WriteLine("220 test")
+                    Do
+                        Line = Reader.ReadLine
+                        If Line Is Nothing Then Exit Do
+                        Select Case UCase(Left(Line, 4))
+                            Case "DATA"
+                                Writer.WriteLine("354 go on")
+                                Text = ""
+                                Do
+                                    Line = Reader.ReadLine
+                                    If Line Is Nothing OrElse Line = "." Then Exit Do
+                                    Text = Text & Line & vbCrLf
+                                Loop
+                                Messages.Add(Text)
+                                Writer.WriteLine("250 OK")
+                            Case "QUIT"
+                                Writer.WriteLine("221 bye")
+                                Exit Do
+                            Case Else
+                                Writer.WriteLine("250 OK")
+                        End Select
+                    Loop
+                    Client.Close()
+                Loop
+            Catch ex As Exception
+            End Try
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            Listener.Stop()
+        End Sub
+    End Class
 End Module

@@ -1,0 +1,72 @@
+''' <summary>
+''' The start: frmMain and the splash run on threads of their own as Main runs them.
+''' </summary>
+Public Class MainFormTests
+    Public Sub New()
+        Init()
+    End Sub
+
+    <Fact>
+    Public Sub WindowLoadsTheSavedServersAndQueriesThem()
+        Dim Port As Integer = FreePort()
+        Dim Silent As Integer = FreePort()
+        Dim Form As frmMain = Nothing
+        IO.File.WriteAllText(IO.Path.Combine(Application.StartupPath, "servers.xml"), _
+            "<Servers><S1 GameName=""Quake 3"" Address=""127.0.0.1"" GamePort=""" & Port & """ QueryPort=""" & Port & """ />" & _
+            "<S2 GameName=""Quake 2"" Address=""127.0.0.1"" GamePort=""" & Silent & """ QueryPort=""" & Silent & """ /></Servers>")
+
+        Using gs As New GameServer("quake3", Port, State("Bob"))
+            Dim SplashThread As New Thread(Sub() Application.Run(splash))
+            SplashThread.Start()
+            Dim MainThread As New Thread(Sub()
+                                             Form = New frmMain
+                                             Application.Run(Form)
+                                         End Sub)
+            MainThread.Start()
+            Assert.True(WaitFor(Function() Not Form Is Nothing AndAlso Form.lstServers.Items.Count = 2))
+            Dim Answered As clsServer = Servers.Item("127.0.0.1:" & Port)
+            Dim Offline As clsServer = Servers.Item("127.0.0.1:" & Silent)
+
+            Assert.True(WaitFor(Function() Answered.LItem.SubItems(2).Text = "Test Server" And Offline.TimedOut = 1))
+            Assert.Equal(New String() {"Quake 3", "127.0.0.1:" & Port, "1/16", "dm6"}, New String() {Answered.LItem.Text, Answered.LItem.SubItems(1).Text, Answered.LItem.SubItems(5).Text, Answered.LItem.SubItems(7).Text})
+            Assert.Equal(Color.FromArgb(Settings.MainColors.Offline), Offline.LItem.BackColor)
+            Assert.True(SplashThread.Join(5000))
+
+            ' A click on a column sorts by it, a second click on it reverses the order.
+            Dim Click As Reflection.MethodInfo = GetType(frmMain).GetMethod("lstServers_ColumnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+            Form.Invoke(Sub() Click.Invoke(Form, New Object() {Form.lstServers, New ColumnClickEventArgs(0)}))
+            Assert.Equal("Quake 2", Form.lstServers.Items(0).Text)
+            Form.Invoke(Sub() Click.Invoke(Form, New Object() {Form.lstServers, New ColumnClickEventArgs(0)}))
+            Assert.Equal("Quake 3", Form.lstServers.Items(0).Text)
+
+            Form.Invoke(Sub() Form.Close())
+            Assert.True(MainThread.Join(5000))
+        End Using
+        Assert.True(bExit)
+        Assert.True(IO.File.Exists(IO.Path.Combine(Application.StartupPath, "servers.xml")))
+
+        ' The audio and slider threads ended with the window; later tests need them again.
+        bExit = False
+        Sounds = New clsAudioPlayer
+        Slider = New clsSlider
+        Servers.Clear()
+        IO.File.Delete(IO.Path.Combine(Application.StartupPath, "servers.xml"))
+    End Sub
+
+    <Fact>
+    Public Sub EachEngineGetsItsProtocol()
+        Dim Expected As New Dictionary(Of String, String) From {
+            {"Serious Sam", "GameSpyProtocol"}, {"Unreal Tournament", "GameSpyProtocol2"}, {"Unreal", "GameSpyProtocol3"},
+            {"Battlefield 2", "GameSpyProtocol4"}, {"QuakeWorld", "QuakeWorldProtocol"}, {"Quake 2", "Quake2Protocol"},
+            {"Quake 3", "Quake3Protocol"}, {"Quake 4", "Quake4Protocol"}, {"Halo", "HaloProtocol"}, {"Painkiller", "HaloProtocol2"},
+            {"Half Life", "HalfLifeProtocol"}, {"Ventrilo", "VentProtocol"}, {"Raven Shield", "RVSProtocol"}, {"Far Cry", "FCProtocol"},
+            {"TeamSpeak", "TSProtocol"}, {"Neverwinter Nights", "NWNProtocol"}, {"Medal of Honor", "MOHProtocol"},
+            {"Doom 3", "Doom3Protocol"}, {"Test Source Game", "SourceProtocol"}, {"Counter-Strike: Source", "SteamProtocol"}}
+        Dim s As New clsServer
+
+        For Each Pair As KeyValuePair(Of String, String) In Expected
+            s.GameName = Pair.Key
+            Assert.Equal(Pair.Value, frmMain.CreateProtocol(s).GetType.Name)
+        Next
+    End Sub
+End Class
