@@ -20,6 +20,8 @@ Friend Module Helpers
         CallPrivate("LoadSettings")
         Games.AddGame("Test Source Game", 27015, clsGame.EnumEngine.Source, 0, "css", False)
         Settings.QueryRetry = 1
+        ' Tray balloons rather than sliders, so that the tests' events fill no slider slots.
+        Settings.VisType = 0
         Main = New frmMain
     End Sub
 

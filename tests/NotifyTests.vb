@@ -23,6 +23,7 @@ Public Class NotifyTests
     Public Sub OutageIsToldOnceAndTheAnswerAfterIt()
         Dim Port As Integer = FreePort()
         Dim LogFile As String = IO.Path.GetTempFileName
+        Settings.VisType = 1
         Using gs As New GameServer("quake3", Port, State("Bob"))
             Dim s As clsServer = NewServer("Quake 3", Port)
             s.LogDetails = True
@@ -44,6 +45,7 @@ Public Class NotifyTests
             Assert.Equal(2, Lines.Length)
             Assert.EndsWith(vbTab & "Test Server" & vbTab & "dm6" & vbTab & "1/16" & vbTab & s.Ping & vbTab & "Bob", Lines(1))
         End Using
+        Settings.VisType = 0
         IO.File.Delete(LogFile)
     End Sub
 
