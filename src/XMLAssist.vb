@@ -123,7 +123,8 @@ Module XMLAssist
     End Function
 
     Public Function XMLCopyAttribute(ByVal vxmlSourceNode As System.Xml.XmlNode, ByVal vxmlDestNode As System.Xml.XmlNode, ByVal vstrSrceAttribName As String) As Boolean
-
+        If Not XMLAttributeValueExists(vxmlSourceNode, vstrSrceAttribName) Then Return False
+        Return XMLSetAttributeValue(vxmlDestNode, vstrSrceAttribName, XMLGetAttributeText(vxmlSourceNode, vstrSrceAttribName))
     End Function
     'XMLRemoveAttribute removes an attribute value from a node if it exists, returns true if successful
     Public Function XMLRemoveAttribute(ByVal vobjNode As System.Xml.XmlNode, ByVal vstrAttribName As String) As Boolean
@@ -197,6 +198,9 @@ Module XMLAssist
     End Function
     Public Function XmlGetParamPayload(ByVal xmlDoc As xml.XmlDocument, ByVal ParamNo As Integer) As xml.XmlNode
         Dim xmlNode As xml.XmlNode
+        ' The payload is the first child of the PARAMETER whose INDEX is ParamNo.
+        xmlNode = xmlDoc.ChildNodes(0).SelectSingleNode("//PARAMETER[@INDEX=" & ParamNo & "]")
+        If Not xmlNode Is Nothing Then xmlNode = xmlNode.FirstChild
         Return xmlNode
     End Function
 

@@ -132,11 +132,20 @@ Friend Module Helpers
     End Class
 
     ''' <summary>
+    ''' The SMTP listener of the run, emptied of the messages of earlier tests.
+    ''' </summary>
+    Friend Function MailListener() As SmtpListener
+        If Listener Is Nothing Then Listener = New SmtpListener
+        Listener.Messages.Clear()
+        Return Listener
+    End Function
+    Private Listener As SmtpListener
+
+    ''' <summary>
     ''' A small SMTP listener on 127.0.0.1 port 25, where the program sends its mail; it keeps the
     ''' text of each message.
     ''' </summary>
     Friend Class SmtpListener
-        Implements IDisposable
         Friend Messages As New List(Of String)
         Private Listener As New TcpListener(IPAddress.Loopback, 25)
 
@@ -184,10 +193,6 @@ Friend Module Helpers
                 Loop
             Catch ex As Exception
             End Try
-        End Sub
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-            Listener.Stop()
         End Sub
     End Class
 End Module

@@ -127,7 +127,8 @@ Public Class NotifyTests
         Settings.EmailTimeouts = "2"
         Settings.EmailRepeat = "Send only once"
         Try
-            Using Mail As New SmtpListener, gs As New GameServer("quake3", Port, State())
+            Dim Mail As SmtpListener = MailListener()
+            Using gs As New GameServer("quake3", Port, State())
                 Dim s As clsServer = NewServer("Quake 3", Port)
                 gs.State.Silent = True
                 s.ServerProtocol.Query()
