@@ -63,6 +63,17 @@ Public Class RulesTests
     End Sub
 
     <Fact>
+    Public Sub PlaySoundPlaysAWaveAndPassesOverAnythingElse()
+        Dim NotAWave As String = IO.Path.GetTempFileName
+        IO.File.WriteAllText(NotAWave, "text")
+
+        Assert.True(PlaySoundW(CType(Settings.Sounds("Server Online"), clsSound).Path))
+        ' Passed over without stopping the caller.
+        PlaySoundW(NotAWave)
+        IO.File.Delete(NotAWave)
+    End Sub
+
+    <Fact>
     Public Sub FriendsMapsAndGamePathsAreReadBackAsSaved()
         Dim m As New clsMap
         Settings.Friends = New Collection
