@@ -33,7 +33,8 @@ Partial Public Class frmSlider
     End Sub
 
     Private Sub Slider_Close(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tmrClose.Tick, MyBase.Click, lblTitle.Click, lblText.Click
-        tmrClose.Stop()
+        ' The timer keeps running: Mono ignores Close while a modal window elsewhere disables the
+        ' slider, and the next tick tries again.
         Me.Close()
     End Sub
 End Class
