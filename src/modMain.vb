@@ -57,11 +57,21 @@ Module modMain
     End Structure
 
     ''' <summary>
-    ''' True when another process runs under this program's process name.
+    ''' True when another process runs under this program's process name. Mono names another
+    ''' process after the runtime, so there the runtime's processes are asked for their command line.
     ''' </summary>
     Public Function PreviousInstance() As Boolean
         Dim CurrentProcess As Process = Process.GetCurrentProcess()
-        Return Process.GetProcessesByName(CurrentProcess.ProcessName).Length > 1
+        Dim CommandLine As String = "/proc/{0}/cmdline"
+        If Process.GetProcessesByName(CurrentProcess.ProcessName).Length > 1 Then Return True
+        For Each p As Process In Process.GetProcesses()
+            Try
+                If p.Id <> CurrentProcess.Id AndAlso p.ProcessName.StartsWith("mono") AndAlso _
+                    IO.File.ReadAllText(String.Format(CommandLine, p.Id)).Contains(CurrentProcess.ProcessName & ".exe") Then Return True
+            Catch ex As Exception
+            End Try
+        Next
+        Return False
     End Function
 
     ''' <summary>

@@ -54,6 +54,21 @@ Public Class MainFormTests
     End Sub
 
     <Fact>
+    Public Sub SecondStartEndsAtOnce()
+        Dim Start As New ProcessStartInfo(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "MireRen.exe"))
+        Start.UseShellExecute = False
+        Dim First As Process = Process.Start(Start)
+        Try
+            Thread.Sleep(1000)
+            Dim Second As Process = Process.Start(Start)
+            Assert.True(Second.WaitForExit(10000))
+            Assert.False(First.HasExited)
+        Finally
+            First.Kill()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub EachEngineGetsItsProtocol()
         Dim Expected As New Dictionary(Of String, String) From {
             {"Serious Sam", "GameSpyProtocol"}, {"Unreal Tournament", "GameSpyProtocol2"}, {"Unreal", "GameSpyProtocol3"},
