@@ -20,7 +20,8 @@ Public Class EmailTests
         Form = New frmEmailSettings
         FormThread = New Thread(Sub() Application.Run(Form))
         FormThread.Start()
-        Assert.True(WaitFor(Function() Form.IsHandleCreated))
+        ' Load fills the repeat list and then the fields from Settings.
+        Assert.True(WaitFor(Function() Form.IsHandleCreated AndAlso Form.cmbSendRepeat.Items.Count = 7))
         Form.Invoke(Sub()
                         Form.chkEnable.Checked = True
                         Form.txtTo.Text = "admin@example.com"

@@ -3,18 +3,23 @@
 ''' between queries.
 ''' </summary>
 Public Class NotifyTests
+    Private ReadOnly Logged As Integer
+
     Public Sub New()
         Init()
         Settings.Friends = New Collection
         Settings.FavMaps = New Collection
+        Logged = Settings.MsgHistory.Count
     End Sub
 
     ''' <summary>
-    ''' What was told of the server, in order.
+    ''' What this test told of the server, in order.
     ''' </summary>
     Private Function Told(ByVal s As clsServer) As List(Of String)
+        Dim h As clsHistory
         Told = New List(Of String)
-        For Each h As clsHistory In Settings.MsgHistory
+        For i As Integer = Logged + 1 To Settings.MsgHistory.Count
+            h = CType(Settings.MsgHistory(i), clsHistory)
             If h.Message.StartsWith(s.ServerID & " ") Then Told.Add(h.Message.Substring(s.ServerID.Length + 1))
         Next
     End Function
@@ -108,7 +113,7 @@ Public Class NotifyTests
             SetValue(Before)
             s.ServerProtocol.Query()
             s.ServerProtocol.Query()
-            Assert.Equal(0, Told(s).Count)
+            Assert.Empty(Told(s))
             SetValue(After)
             s.ServerProtocol.Query()
             s.ServerProtocol.Query()
