@@ -57,7 +57,8 @@ Public Class NotifyTests
     <Fact>
     Public Sub FriendsArrivingAndLeavingAreTold()
         Dim Port As Integer = FreePort()
-        AddFriend("alice")
+        Dim Sound As String = IO.Path.Combine(IO.Path.GetTempPath, "alice.wav")
+        AddFriend("alice").AudioFile = Sound
         Using gs As New GameServer("quake3", Port, State("Bob"))
             Dim s As clsServer = NewServer("Quake 3", Port)
             s.ServerProtocol.Query()
@@ -69,6 +70,9 @@ Public Class NotifyTests
 
             Assert.Equal(New String() {"Server Active", "Friend Online: Alice", "Friend Offline: Alice"}, Told(s).ToArray)
             Assert.Equal(0, s.FriendList.Count)
+            ' The friend's own sound goes to the audio player rather than the Friend Offline one.
+            Dim LastFile As Reflection.FieldInfo = GetType(clsAudioPlayer).GetField("LastFile", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+            Assert.True(WaitFor(Function() CStr(LastFile.GetValue(Sounds)) = Sound))
         End Using
     End Sub
 
