@@ -77,8 +77,8 @@ Partial Public Class frmServerDetails
     End Sub
 
     Private Sub cmdRefresh_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdRefresh.Click
-        Dim t As New Threading.Thread(AddressOf Server.ServerProtocol.Query)
-        t.Start()
+        ' Off the window's thread, and never while the server's query is already running.
+        MainForm.QueryServer(Server)
     End Sub
 
     Private Sub cmdClose_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdClose.Click
