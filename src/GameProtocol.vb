@@ -163,7 +163,7 @@ Public Class GameProtocol
         Dim i As Integer
         Dim j As Integer
         For i = 0 To s.Length - 2
-            If s(i).ToLower.Equals(key.ToLower) Then
+            If LCase(s(i)) = key.ToLower Then
                 If trimChar.Length > 0 Then
                     j = InStr(s(i + 1), trimChar)
                     If j > 0 Then

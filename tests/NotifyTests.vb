@@ -95,6 +95,22 @@ Public Class NotifyTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' A Steam server's SettingList holds only empty entries.
+    ''' </summary>
+    <Fact>
+    Public Sub MemoOfAKeyThatIsNotThereReadsNotAvailable()
+        Dim Port As Integer = FreePort()
+        Using gs As New GameServer("steam", Port, State("Bob"))
+            Dim s As clsServer = NewServer("Counter-Strike: Source", Port)
+            s.ShortMemo = "%sv_gravity%"
+            s.ServerProtocol.Query()
+
+            Assert.Equal("sv_gravity:N/A", s.LItem.SubItems(8).Text)
+            Assert.Equal(New String() {"Server Active"}, Told(s).ToArray)
+        End Using
+    End Sub
+
     <Theory>
     <InlineData(eComparison.EQUAL, "mapname", "dm2", "dm1", "dm2")>
     <InlineData(eComparison.NOTEQUAL, "mapname", "dm1", "dm1", "dm2")>
