@@ -198,6 +198,12 @@ Public Class GameProtocol
 
     End Sub
     Protected Sub RaiseTimeout()
+        ' Mono's Windows Forms is not safe for changes from other threads, so the row and the
+        ' handlers of the event run on the thread of the list that holds the row.
+        If Not Server.LItem.ListView Is Nothing AndAlso Server.LItem.ListView.InvokeRequired Then
+            Server.LItem.ListView.Invoke(New MethodInvoker(AddressOf RaiseTimeout))
+            Exit Sub
+        End If
         SyncLock Server.LItem
             If Server.UseColorMain And Server.UseCustomColors Then
                 Server.LItem.BackColor = Color.FromArgb(Server.BackgroundIcon)
@@ -213,6 +219,11 @@ Public Class GameProtocol
         RaiseEvent TimeOutEvent(Me)
     End Sub
     Protected Sub RaiseUpdate()
+        ' On the thread of the list, as in RaiseTimeout.
+        If Not Server.LItem.ListView Is Nothing AndAlso Server.LItem.ListView.InvokeRequired Then
+            Server.LItem.ListView.Invoke(New MethodInvoker(AddressOf RaiseUpdate))
+            Exit Sub
+        End If
         SyncLock Server.LItem
             Dim compare As String
             Dim fields() As String

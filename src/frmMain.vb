@@ -124,7 +124,9 @@ Partial Public Class frmMain
         Try
             s.ServerProtocol.Query()
         Catch ex As Exception
-            AppendLog("Query failed: " & ex.Message, s)
+            ' A query that the window's closing cut off is no failure. Under Mono, Invoke wraps what
+            ' the window's thread threw.
+            If Not bExit Then AppendLog("Query failed: " & ex.GetBaseException.Message, s)
         Finally
             Busy.Remove(s.ServerID)
         End Try

@@ -6,27 +6,55 @@ Public Class MainFormTests
         Init()
     End Sub
 
-    <Fact>
-    Public Sub WindowLoadsTheSavedServersAndQueriesThem()
-        Dim Port As Integer = FreePort()
+    Private Form As frmMain
+    Private SplashThread As Thread
+    Private MainThread As Thread
+    Private Answered As clsServer
+    Private Offline As clsServer
+
+    ''' <summary>
+    ''' Saves a Quake 3 server at Port and a Quake 2 one that does not answer, then runs the splash
+    ''' and the window on threads of their own, as Main does, until the window lists both.
+    ''' </summary>
+    Private Sub Start(ByVal Port As Integer)
         Dim Silent As Integer = FreePort()
-        Dim Form As frmMain = Nothing
         IO.File.WriteAllText(IO.Path.Combine(Application.StartupPath, "servers.xml"), _
             "<Servers><S1 GameName=""Quake 3"" Address=""127.0.0.1"" GamePort=""" & Port & """ QueryPort=""" & Port & """ />" & _
             "<S2 GameName=""Quake 2"" Address=""127.0.0.1"" GamePort=""" & Silent & """ QueryPort=""" & Silent & """ /></Servers>")
+        splash = New frmSplash
+        SplashThread = New Thread(Sub() Application.Run(splash))
+        SplashThread.Start()
+        MainThread = New Thread(Sub()
+                                    Form = New frmMain
+                                    Application.Run(Form)
+                                End Sub)
+        MainThread.Start()
+        Assert.True(WaitFor(Function() Not Form Is Nothing AndAlso Form.lstServers.Items.Count = 2))
+        Answered = Servers.Item("127.0.0.1:" & Port)
+        Offline = Servers.Item("127.0.0.1:" & Silent)
+    End Sub
+
+    ''' <summary>
+    ''' The window has closed and saved the servers. The audio and slider threads end with it; later
+    ''' tests need them again.
+    ''' </summary>
+    Private Sub Ended()
+        Assert.True(MainThread.Join(5000))
+        Assert.True(bExit)
+        Assert.True(IO.File.Exists(IO.Path.Combine(Application.StartupPath, "servers.xml")))
+        bExit = False
+        Sounds = New clsAudioPlayer
+        Slider = New clsSlider
+        Servers.Clear()
+        IO.File.Delete(IO.Path.Combine(Application.StartupPath, "servers.xml"))
+    End Sub
+
+    <Fact>
+    Public Sub WindowLoadsTheSavedServersAndQueriesThem()
+        Dim Port As Integer = FreePort()
 
         Using gs As New GameServer("quake3", Port, State("Bob"))
-            Dim SplashThread As New Thread(Sub() Application.Run(splash))
-            SplashThread.Start()
-            Dim MainThread As New Thread(Sub()
-                                             Form = New frmMain
-                                             Application.Run(Form)
-                                         End Sub)
-            MainThread.Start()
-            Assert.True(WaitFor(Function() Not Form Is Nothing AndAlso Form.lstServers.Items.Count = 2))
-            Dim Answered As clsServer = Servers.Item("127.0.0.1:" & Port)
-            Dim Offline As clsServer = Servers.Item("127.0.0.1:" & Silent)
-
+            Start(Port)
             Assert.True(WaitFor(Function() Answered.LItem.SubItems(2).Text = "Test Server" And Offline.TimedOut = 1))
             Assert.Equal(New String() {"Quake 3", "127.0.0.1:" & Port, "1/16", "dm6"}, New String() {Answered.LItem.Text, Answered.LItem.SubItems(1).Text, Answered.LItem.SubItems(5).Text, Answered.LItem.SubItems(7).Text})
             Assert.Equal(Color.FromArgb(Settings.MainColors.Offline), Offline.LItem.BackColor)
@@ -40,17 +68,34 @@ Public Class MainFormTests
             Assert.Equal("Quake 3", Form.lstServers.Items(0).Text)
 
             Form.Invoke(Sub() Form.Close())
-            Assert.True(MainThread.Join(5000))
+            Ended()
         End Using
-        Assert.True(bExit)
-        Assert.True(IO.File.Exists(IO.Path.Combine(Application.StartupPath, "servers.xml")))
+    End Sub
 
-        ' The audio and slider threads ended with the window; later tests need them again.
-        bExit = False
-        Sounds = New clsAudioPlayer
-        Slider = New clsSlider
-        Servers.Clear()
-        IO.File.Delete(IO.Path.Combine(Application.StartupPath, "servers.xml"))
+    ''' <summary>
+    ''' The timer queries on pool threads, but Mono's controls may only be changed on their own
+    ''' thread.
+    ''' </summary>
+    <Fact>
+    Public Sub AnswersAndTimeoutsAreToldOnTheWindowsThread()
+        Dim Port As Integer = FreePort()
+        Dim Updated As Thread = Nothing
+        Dim TimedOut As Thread = Nothing
+        Dim Refresh As Integer = Settings.Refresh
+        Settings.Refresh = 1
+
+        Using gs As New GameServer("quake3", Port, State("Bob"))
+            Start(Port)
+            AddHandler Answered.ServerProtocol.ServerUpdate, Sub(gp) Updated = Thread.CurrentThread
+            AddHandler Offline.ServerProtocol.TimeOutEvent, Sub(gp) TimedOut = Thread.CurrentThread
+            Assert.True(WaitFor(Function() Not Updated Is Nothing And Not TimedOut Is Nothing))
+            Assert.Same(MainThread, Updated)
+            Assert.Same(MainThread, TimedOut)
+
+            Form.Invoke(Sub() Form.Close())
+            Ended()
+        End Using
+        Settings.Refresh = Refresh
     End Sub
 
     <Fact>
