@@ -335,9 +335,9 @@ Partial Public Class frmMain
         Me.Activate()
     End Sub
 
-    Private Sub frmMain_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
+    Private Sub frmMain_Closing(ByVal sender As Object, ByVal e As FormClosingEventArgs) Handles MyBase.FormClosing
         ' When the user closes the window, it hides to the tray if the settings ask for it.
-        If Not ExitChosen AndAlso Settings.MainTray AndAlso QueryUnloadMode() = QueryUnloadModes.MenuClose Then
+        If Not ExitChosen AndAlso Settings.MainTray AndAlso e.CloseReason = CloseReason.UserClosing Then
             e.Cancel = True
             Me.Hide()
         End If

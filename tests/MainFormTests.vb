@@ -99,6 +99,24 @@ Public Class MainFormTests
     End Sub
 
     <Fact>
+    Public Sub UsersCloseHidesTheWindowToTheTrayAndExitEndsIt()
+        Settings.MainTray = True
+        Try
+            Start(FreePort())
+            ' Under Mono a close from code comes as the user's, as from the title bar.
+            Form.Invoke(Sub() Form.Close())
+            Assert.False(Form.Invoke(Function() Form.Visible))
+            Assert.True(MainThread.IsAlive)
+            Assert.False(bExit)
+
+            Form.Invoke(Sub() Form.mnuExit.PerformClick())
+            Ended()
+        Finally
+            Settings.MainTray = False
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub SecondStartEndsAtOnce()
         Dim Start As New ProcessStartInfo(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "MireRen.exe"))
         Start.UseShellExecute = False
