@@ -162,6 +162,7 @@ Public Class GameProtocol
     Friend Function FindKey(ByRef s() As String, ByVal key As String, Optional ByVal def As String = "", Optional ByVal trimChar As String = vbLf, Optional ByVal NoStrip As Boolean = False) As String
         Dim i As Integer
         Dim j As Integer
+        If s Is Nothing Then Return def
         For i = 0 To s.Length - 2
             If LCase(s(i)) = key.ToLower Then
                 If trimChar.Length > 0 Then

@@ -96,13 +96,16 @@ Public Class NotifyTests
     End Sub
 
     ''' <summary>
-    ''' A Steam server's SettingList holds only empty entries.
+    ''' A Steam server's SettingList holds only empty entries; a Ventrilo server has none.
     ''' </summary>
-    <Fact>
-    Public Sub MemoOfAKeyThatIsNotThereReadsNotAvailable()
+    <Theory>
+    <InlineData("Counter-Strike: Source", "steam")>
+    <InlineData("Ventrilo", "vent")>
+    Public Sub MemoOfAKeyThatIsNotThereReadsNotAvailable(ByVal GameName As String, ByVal Protocol As String)
         Dim Port As Integer = FreePort()
-        Using gs As New GameServer("steam", Port, State("Bob"))
-            Dim s As clsServer = NewServer("Counter-Strike: Source", Port)
+        Settings.Ventrilo = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "VentStatus.exe")
+        Using gs As New GameServer(Protocol, Port, State("Bob"))
+            Dim s As clsServer = NewServer(GameName, Port)
             s.ShortMemo = "%sv_gravity%"
             s.ServerProtocol.Query()
 
