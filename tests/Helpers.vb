@@ -15,6 +15,11 @@ Friend Module Helpers
         If Started Then Exit Sub
         Started = True
         APPNAME = "MireRen Tests"
+        ' Each run starts from the program's defaults, not from paths an earlier run saved elsewhere.
+        Try
+            DeleteSetting(APPNAME)
+        Catch ex As ArgumentException
+        End Try
         Settings.MsgHistory = New Collection
         CallPrivate("InitGames")
         CallPrivate("LoadSettings")
