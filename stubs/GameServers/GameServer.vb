@@ -74,6 +74,9 @@ Public Class GameServer
                 Exit Sub
             Catch ex As SocketException
                 If Udp.Client Is Nothing Then Exit Sub
+            Catch ex As NullReferenceException When Udp.Client Is Nothing
+                ' Mono's Receive throws this when Dispose closes the client during the call.
+                Exit Sub
             End Try
         Loop
     End Sub
