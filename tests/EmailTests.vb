@@ -3,6 +3,7 @@
 ''' the test's SMTP listener.
 ''' </summary>
 Public Class EmailTests
+    Implements IDisposable
     Private Form As frmEmailSettings
     Private FormThread As Thread
 
@@ -16,12 +17,24 @@ Public Class EmailTests
         SaveSetting(APPNAME, "Email", "To", "old@example.com")
     End Sub
 
+    ''' <summary>
+    ''' The window closes after each test, also after a failed assert.
+    ''' </summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If Not FormThread Is Nothing AndAlso FormThread.IsAlive Then
+            If Form.IsHandleCreated Then Form.BeginInvoke(New MethodInvoker(AddressOf Form.Close))
+            FormThread.Join(5000)
+        End If
+    End Sub
+
     Private Sub OpenWindow(ByVal Fill As Action)
+        Dim Shown As Boolean
         Form = New frmEmailSettings
+        AddHandler Form.Shown, Sub() Shown = True
         FormThread = New Thread(Sub() Application.Run(Form))
         FormThread.Start()
-        ' Load fills the repeat list and then the fields from Settings.
-        Assert.True(WaitFor(Function() Form.IsHandleCreated AndAlso Form.cmbSendRepeat.Items.Count = 7))
+        ' Load fills the repeat list and then the fields from Settings; Shown comes after it.
+        Assert.True(WaitFor(Function() Shown))
         Form.Invoke(Sub()
                         Form.chkEnable.Checked = True
                         Form.txtTo.Text = "admin@example.com"
@@ -61,7 +74,6 @@ Public Class EmailTests
         Assert.False(FormThread.Join(500))
         Assert.Equal("old@example.com", Settings.EmailTo)
         Assert.Equal("old@example.com", GetSetting(APPNAME, "Email", "To"))
-        Form.Invoke(Sub() Form.Close())
     End Sub
 
     <Fact>
@@ -76,7 +88,6 @@ Public Class EmailTests
 
         Assert.Equal(1, Mail.Messages.Count)
         Assert.Contains("Test Message!", Mail.Messages(0))
-        Form.Invoke(Sub() Form.Close())
     End Sub
 
     <Theory>

@@ -22,26 +22,32 @@ Public Class FormTests
             s.ServerDetails = Details
             Dim t As New Thread(Sub() Application.Run(Details))
             t.Start()
-            Assert.True(WaitFor(Function() Details.IsHandleCreated))
+            Try
+                Assert.True(WaitFor(Function() Details.IsHandleCreated))
 
-            s.ServerProtocol.Query()
-            Assert.True(WaitFor(Function() Details.lstPlayers.Items.Count = 2))
-            Assert.Contains("Name: Test Server", Details.lblInfo.Text)
-            Assert.Contains("Players: 2/16", Details.lblInfo.Text)
-            With Details.lstPlayers
-                Assert.Equal(New String() {"Bob", "10", "50"}, New String() {.Items(0).Text, .Items(0).SubItems(1).Text, .Items(0).SubItems(2).Text})
-                Assert.Equal(Color.FromArgb(Settings.FriendColor), .Items(0).ForeColor)
-                Assert.Equal(Color.Orange.ToArgb, .Items(1).ForeColor.ToArgb)
-            End With
-            Assert.Contains(Details.lstSettings.Items.Cast(Of ListViewItem), Function(i) i.Text = "mapname" And i.SubItems(1).Text = "dm6")
+                s.ServerProtocol.Query()
+                ' Read on the window's thread, which fills the players and then the settings in one go.
+                Assert.True(WaitFor(Function() CInt(Details.Invoke(Function() Details.lstPlayers.Items.Count)) = 2))
+                Assert.Contains("Name: Test Server", Details.lblInfo.Text)
+                Assert.Contains("Players: 2/16", Details.lblInfo.Text)
+                With Details.lstPlayers
+                    Assert.Equal(New String() {"Bob", "10", "50"}, New String() {.Items(0).Text, .Items(0).SubItems(1).Text, .Items(0).SubItems(2).Text})
+                    Assert.Equal(Color.FromArgb(Settings.FriendColor), .Items(0).ForeColor)
+                    Assert.Equal(Color.Orange.ToArgb, .Items(1).ForeColor.ToArgb)
+                End With
+                Assert.Contains(Details.lstSettings.Items.Cast(Of ListViewItem), Function(i) i.Text = "mapname" And i.SubItems(1).Text = "dm6")
 
-            gs.State.Silent = True
-            s.ServerProtocol.Query()
-            Assert.True(WaitFor(Function() Details.lblInfo.Text.Contains("The server does not answer.")))
+                gs.State.Silent = True
+                s.ServerProtocol.Query()
+                Assert.True(WaitFor(Function() Details.lblInfo.Text.Contains("The server does not answer.")))
 
-            Details.Invoke(Sub() Details.cmdClose.PerformClick())
-            Assert.True(t.Join(5000))
-            Assert.Null(s.ServerDetails)
+                Details.Invoke(Sub() Details.cmdClose.PerformClick())
+                Assert.True(t.Join(5000))
+                Assert.Null(s.ServerDetails)
+            Finally
+                If t.IsAlive And Details.IsHandleCreated Then Details.BeginInvoke(New MethodInvoker(AddressOf Details.Close))
+                t.Join(5000)
+            End Try
         End Using
     End Sub
 
@@ -52,7 +58,7 @@ Public Class FormTests
         Slider.Queue("Title", "Text of the message")
 
         Assert.True(WaitFor(Function()
-                                Slide = Application.OpenForms.OfType(Of frmSlider).FirstOrDefault(Function(f) f.lblTitle.Text = "Title")
+                                Slide = Forms().OfType(Of frmSlider).FirstOrDefault(Function(f) f.lblTitle.Text = "Title")
                                 Return Not Slide Is Nothing AndAlso Slide.IsHandleCreated
                             End Function))
         Assert.Equal("Text of the message", Slide.lblText.Text)

@@ -34,12 +34,19 @@ Friend Module Helpers
         GetType(frmMain).Assembly.GetType("MireRen.modMain").GetMethod(Name, BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, Nothing)
     End Sub
 
+    ''' <summary>
+    ''' A free port that no earlier test of the run was given, so that each server's ServerID is new
+    ''' to frmMain.
+    ''' </summary>
     Friend Function FreePort() As Integer
-        Dim l As New TcpListener(IPAddress.Loopback, 0)
-        l.Start()
-        FreePort = CType(l.LocalEndpoint, IPEndPoint).Port
-        l.Stop()
+        Do
+            Dim l As New TcpListener(IPAddress.Loopback, 0)
+            l.Start()
+            FreePort = CType(l.LocalEndpoint, IPEndPoint).Port
+            l.Stop()
+        Loop Until Given.Add(FreePort)
     End Function
+    Private Given As New HashSet(Of Integer)
 
     ''' <summary>
     ''' A server of that game at 127.0.0.1:port, given its row and protocol by frmMain.
@@ -83,8 +90,20 @@ Friend Module Helpers
         Return True
     End Function
 
+    ''' <summary>
+    ''' The open windows at this moment: other threads open and close theirs meanwhile.
+    ''' </summary>
+    Friend Function Forms() As Form()
+        Do
+            Try
+                Return Application.OpenForms.Cast(Of Form).ToArray
+            Catch ex As InvalidOperationException
+            End Try
+        Loop
+    End Function
+
     Friend Function OpenForm(Of T As Form)() As T
-        For Each f As Form In Application.OpenForms
+        For Each f As Form In Forms()
             If TypeOf f Is T Then Return CType(f, T)
         Next
         Return Nothing
@@ -97,8 +116,10 @@ Friend Module Helpers
     Friend Sub Answer(Of T As Form)(ByVal Pick As Func(Of T, Button))
         Dim th As New Thread(Sub()
                                  Dim f As T = Nothing
-                                 If WaitFor(Function() Not OpenForm(Of T)() Is Nothing) Then
-                                     f = OpenForm(Of T)()
+                                 If WaitFor(Function()
+                                                f = OpenForm(Of T)()
+                                                Return Not f Is Nothing AndAlso f.IsHandleCreated
+                                            End Function) Then
                                      f.Invoke(Sub() Pick(f).PerformClick())
                                  End If
                              End Sub)
@@ -107,21 +128,23 @@ Friend Module Helpers
     End Sub
 
     ''' <summary>
-    ''' Closes the message boxes that the code under test shows, and counts them.
+    ''' Closes the message boxes that the code under test shows, and counts each once: a closed box
+    ''' can stay a while in OpenForms.
     ''' </summary>
     Friend Class MessageBoxCloser
         Implements IDisposable
         Friend Count As Integer
         Private Running As Boolean = True
+        Private Closed As New List(Of Form)
 
         Friend Sub New()
             Dim th As New Thread(Sub()
                                      Do While Running
-                                         For Each f As Form In Application.OpenForms
-                                             If f.GetType.Name.Contains("MessageBox") Then
-                                                 Count += 1
+                                         For Each f As Form In Forms()
+                                             If f.GetType.Name.Contains("MessageBox") AndAlso f.IsHandleCreated AndAlso Not Closed.Contains(f) Then
                                                  f.Invoke(Sub() f.Close())
-                                                 Exit For
+                                                 Closed.Add(f)
+                                                 Count = Closed.Count
                                              End If
                                          Next
                                          Thread.Sleep(50)

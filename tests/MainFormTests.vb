@@ -2,6 +2,8 @@
 ''' The start: frmMain and the splash run on threads of their own as Main runs them.
 ''' </summary>
 Public Class MainFormTests
+    Implements IDisposable
+
     Public Sub New()
         Init()
     End Sub
@@ -35,13 +37,23 @@ Public Class MainFormTests
     End Sub
 
     ''' <summary>
-    ''' The window has closed and saved the servers. The audio and slider threads end with it; later
-    ''' tests need them again.
+    ''' The window has closed and saved the servers.
     ''' </summary>
     Private Sub Ended()
         Assert.True(MainThread.Join(5000))
         Assert.True(bExit)
         Assert.True(IO.File.Exists(IO.Path.Combine(Application.StartupPath, "servers.xml")))
+    End Sub
+
+    ''' <summary>
+    ''' After each test, also after a failed assert, the window exits as from its menu. The audio
+    ''' and slider threads end with it; later tests need them again.
+    ''' </summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If MainThread Is Nothing Then Exit Sub
+        If MainThread.IsAlive AndAlso Not Form Is Nothing AndAlso Form.IsHandleCreated Then Form.BeginInvoke(New MethodInvoker(AddressOf Form.mnuExit.PerformClick))
+        MainThread.Join(5000)
+        SplashThread.Join(5000)
         bExit = False
         Sounds = New clsAudioPlayer
         Slider = New clsSlider
@@ -55,7 +67,8 @@ Public Class MainFormTests
 
         Using gs As New GameServer("quake3", Port, State("Bob"))
             Start(Port)
-            Assert.True(WaitFor(Function() Answered.LItem.SubItems(2).Text = "Test Server" And Offline.TimedOut = 1))
+            ' Read on the window's thread, which fills each row in one go.
+            Assert.True(WaitFor(Function() CBool(Form.Invoke(Function() Answered.LItem.SubItems(2).Text = "Test Server" And Offline.TimedOut = 1))))
             Assert.Equal(New String() {"Quake 3", "127.0.0.1:" & Port, "1/16", "dm6"}, New String() {Answered.LItem.Text, Answered.LItem.SubItems(1).Text, Answered.LItem.SubItems(5).Text, Answered.LItem.SubItems(7).Text})
             Assert.Equal(Color.FromArgb(Settings.MainColors.Offline), Offline.LItem.BackColor)
             Assert.True(SplashThread.Join(5000))
@@ -84,18 +97,21 @@ Public Class MainFormTests
         Dim Refresh As Integer = Settings.Refresh
         Settings.Refresh = 1
 
-        Using gs As New GameServer("quake3", Port, State("Bob"))
-            Start(Port)
-            AddHandler Answered.ServerProtocol.ServerUpdate, Sub(gp) Updated = Thread.CurrentThread
-            AddHandler Offline.ServerProtocol.TimeOutEvent, Sub(gp) TimedOut = Thread.CurrentThread
-            Assert.True(WaitFor(Function() Not Updated Is Nothing And Not TimedOut Is Nothing))
-            Assert.Same(MainThread, Updated)
-            Assert.Same(MainThread, TimedOut)
+        Try
+            Using gs As New GameServer("quake3", Port, State("Bob"))
+                Start(Port)
+                AddHandler Answered.ServerProtocol.ServerUpdate, Sub(gp) Updated = Thread.CurrentThread
+                AddHandler Offline.ServerProtocol.TimeOutEvent, Sub(gp) TimedOut = Thread.CurrentThread
+                Assert.True(WaitFor(Function() Not Updated Is Nothing And Not TimedOut Is Nothing))
+                Assert.Same(MainThread, Updated)
+                Assert.Same(MainThread, TimedOut)
 
-            Form.Invoke(Sub() Form.Close())
-            Ended()
-        End Using
-        Settings.Refresh = Refresh
+                Form.Invoke(Sub() Form.Close())
+                Ended()
+            End Using
+        Finally
+            Settings.Refresh = Refresh
+        End Try
     End Sub
 
     <Fact>

@@ -29,28 +29,33 @@ Public Class NotifyTests
         Dim Port As Integer = FreePort()
         Dim LogFile As String = IO.Path.GetTempFileName
         Settings.VisType = 1
-        Using gs As New GameServer("quake3", Port, State("Bob"))
-            Dim s As clsServer = NewServer("Quake 3", Port)
-            s.LogDetails = True
-            s.LogPlayers = True
-            s.LogFile = LogFile
-            s.ServerProtocol.Query()
-            Assert.Equal(0, s.TimedOut)
-            gs.State.Silent = True
-            s.ServerProtocol.Query()
-            s.ServerProtocol.Query()
-            Assert.Equal(2, s.TimedOut)
-            gs.State.Silent = False
-            s.ServerProtocol.Query()
+        Try
+            Using gs As New GameServer("quake3", Port, State("Bob"))
+                Dim s As clsServer = NewServer("Quake 3", Port)
+                s.LogDetails = True
+                s.LogPlayers = True
+                s.LogFile = LogFile
+                s.ServerProtocol.Query()
+                Assert.Equal(0, s.TimedOut)
+                gs.State.Silent = True
+                s.ServerProtocol.Query()
+                s.ServerProtocol.Query()
+                Assert.Equal(2, s.TimedOut)
+                gs.State.Silent = False
+                s.ServerProtocol.Query()
 
-            Assert.Equal(New String() {"Server Active", "Server Offline", "Server Online"}, Told(s).ToArray)
-            Assert.Equal(0, s.TimedOut)
-            Assert.True(WaitFor(Function() Application.OpenForms.OfType(Of frmSlider).Any(Function(f) f.lblText.Text = "Server Offline" And f.lblTitle.Text = "Test Server")))
-            Dim Lines() As String = IO.File.ReadAllLines(LogFile)
-            Assert.Equal(2, Lines.Length)
-            Assert.EndsWith(vbTab & "Test Server" & vbTab & "dm6" & vbTab & "1/16" & vbTab & s.Ping & vbTab & "Bob", Lines(1))
-        End Using
-        Settings.VisType = 0
+                Assert.Equal(New String() {"Server Active", "Server Offline", "Server Online"}, Told(s).ToArray)
+                Assert.Equal(0, s.TimedOut)
+                Assert.True(WaitFor(Function() Forms().OfType(Of frmSlider).Any(Function(f) f.lblText.Text = "Server Offline" And f.lblTitle.Text = "Test Server")))
+                Dim Lines() As String = IO.File.ReadAllLines(LogFile)
+                Assert.Equal(2, Lines.Length)
+                Assert.EndsWith(vbTab & "Test Server" & vbTab & "dm6" & vbTab & "1/16" & vbTab & s.Ping & vbTab & "Bob", Lines(1))
+            End Using
+        Finally
+            Settings.VisType = 0
+            ' Its sliders close by themselves within seconds; none outlives the test.
+            WaitFor(Function() Not Forms().OfType(Of frmSlider).Any(), 15)
+        End Try
         IO.File.Delete(LogFile)
     End Sub
 
