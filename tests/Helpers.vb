@@ -133,9 +133,14 @@ Friend Module Helpers
     ''' </summary>
     Friend Class MessageBoxCloser
         Implements IDisposable
-        Friend Count As Integer
         Private Running As Boolean = True
         Private Closed As New List(Of Form)
+
+        Friend ReadOnly Property Count As Integer
+            Get
+                Return Closed.Count
+            End Get
+        End Property
 
         Friend Sub New()
             Dim th As New Thread(Sub()
@@ -144,7 +149,6 @@ Friend Module Helpers
                                              If f.GetType.Name.Contains("MessageBox") AndAlso f.IsHandleCreated AndAlso Not Closed.Contains(f) Then
                                                  f.Invoke(Sub() f.Close())
                                                  Closed.Add(f)
-                                                 Count = Closed.Count
                                              End If
                                          Next
                                          Thread.Sleep(50)

@@ -8,6 +8,7 @@ Public Class MainFormTests
         Init()
     End Sub
 
+    Private ReadOnly ServersFile As String = IO.Path.Combine(Application.StartupPath, "servers.xml")
     Private Form As frmMain
     Private SplashThread As Thread
     Private MainThread As Thread
@@ -20,7 +21,7 @@ Public Class MainFormTests
     ''' </summary>
     Private Sub Start(ByVal Port As Integer)
         Dim Silent As Integer = FreePort()
-        IO.File.WriteAllText(IO.Path.Combine(Application.StartupPath, "servers.xml"), _
+        IO.File.WriteAllText(ServersFile, _
             "<Servers><S1 GameName=""Quake 3"" Address=""127.0.0.1"" GamePort=""" & Port & """ QueryPort=""" & Port & """ />" & _
             "<S2 GameName=""Quake 2"" Address=""127.0.0.1"" GamePort=""" & Silent & """ QueryPort=""" & Silent & """ /></Servers>")
         splash = New frmSplash
@@ -42,7 +43,7 @@ Public Class MainFormTests
     Private Sub Ended()
         Assert.True(MainThread.Join(5000))
         Assert.True(bExit)
-        Assert.True(IO.File.Exists(IO.Path.Combine(Application.StartupPath, "servers.xml")))
+        Assert.True(IO.File.Exists(ServersFile))
     End Sub
 
     ''' <summary>
@@ -58,7 +59,7 @@ Public Class MainFormTests
         Sounds = New clsAudioPlayer
         Slider = New clsSlider
         Servers.Clear()
-        IO.File.Delete(IO.Path.Combine(Application.StartupPath, "servers.xml"))
+        IO.File.Delete(ServersFile)
     End Sub
 
     <Fact>
