@@ -15,8 +15,8 @@ Public Class clsStringProcessor
     Public ReadOnly Property [EOF]() As Boolean
         Get
             ' Buffer must be set before this is read. With 5 characters, EOF is true once lIndex
-            ' reaches 5.
-            Return lIndex >= sBUFFER.Length
+            ' passes 5, after the last character was read.
+            Return lIndex > sBUFFER.Length
         End Get
     End Property
 
@@ -44,9 +44,8 @@ Public Class clsStringProcessor
         ' InStr returns an absolute position. Example: for "ab" & Chr(0) & "cd" at index 1, l is
         ' 3, the field is "ab" and the index moves to 4.
         l = InStr(lIndex, sBUFFER, Chr(0))
-        If l = 1 Or l = 0 Then
+        If l = 1 Then
             'First character is an empty string terminator
-            'OR no terminator is left, so return an empty string
             lIndex += 1
             Temp = ""
         ElseIf l > 0 Then

@@ -18,6 +18,16 @@ Public Class RulesTests
     End Sub
 
     <Fact>
+    Public Sub StringProcessorReadsTheLastByteAndAFieldWithoutTerminator()
+        Dim p As New clsStringProcessor("a" & vbNullChar & "bc")
+        Assert.Equal("a", p.ReadString)
+        Assert.Equal(CByte(Asc("b")), p.ReadByte)
+        Assert.False(p.EOF)
+        Assert.Equal("c", p.ReadString)
+        Assert.True(p.EOF)
+    End Sub
+
+    <Fact>
     Public Sub GetPathKeepsTheLastBackslashAndStripSlashRemovesOne()
         Assert.Equal("C:\Games\", GetPath("C:\Games\a.exe"))
         Assert.Null(GetPath("a.exe"))
