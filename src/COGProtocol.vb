@@ -165,9 +165,10 @@ Public NotInheritable Class Quake4Protocol : Inherits GameProtocol
         Dim destStr As String
 
         ' The rule block lies between the first null-2-null marker and the next triple null. For
-        ' example, a marker at 10 and an end at 50 give Mid(s, 13, 37).
+        ' example, a marker at 10 and an end at 50 give Mid(s, 13, 37). Without a marker the end
+        ' is searched from the start, and no rules are read.
         lcIndex1 = InStr(sOutString, Chr(0) & Chr(2) & Chr(0))
-        lcIndex2 = InStr(lcIndex1, sOutString, Chr(0) & Chr(0) & Chr(0))
+        lcIndex2 = InStr(lcIndex1 + 1, sOutString, Chr(0) & Chr(0) & Chr(0))
         If lcIndex1 > 0 And lcIndex2 > 0 Then
             destStr = Mid(sOutString, (lcIndex1 + 3), (lcIndex2 - lcIndex1 - 3))
         End If
@@ -520,6 +521,8 @@ Public NotInheritable Class HalfLifeProtocol : Inherits GameProtocol
         While lastPos > 0
             sName = Mid(rawName, numPlayers + 1, (lastPos - numPlayers - 1))
             sClan = AscW(Mid(rawName, lastPos + 1, 1))
+            ' The record holds no ping, so the player gets the ping of this reply.
+            sPing = lPing
 
             numPlayers = lastPos + 9
             lastPos = InStr(numPlayers, rawName, Chr(0))
@@ -814,8 +817,8 @@ Public NotInheritable Class FCProtocol : Inherits GameProtocol
                 If b > 0 Then
                     d = b + 14
                     c = d
-                    inName = False
                 End If
+                inName = False
 
                 sName = StripCodes(sName, "$")
                 sPing = AscW(sPing)

@@ -80,6 +80,7 @@ Public Class GameProtocol
                 lPing = Environment.TickCount - start2
             End If
         Catch ex As Exception
+            s.Close()
             Return False
         End Try
         start = Environment.TickCount
@@ -88,6 +89,7 @@ Public Class GameProtocol
             Try
                 s.Send(QueryData, QueryData.Length, 0)
             Catch
+                s.Close()
                 Return False
             End Try
             If Server.Game.Engine = clsGame.EnumEngine.TeamSpeak Then
@@ -111,6 +113,7 @@ Public Class GameProtocol
                 Try
                     s.Receive(b, b.Length, 0)
                 Catch
+                    s.Close()
                     Return False
                 End Try
                 Data = DecodeString(b)

@@ -192,15 +192,16 @@ Public NotInheritable Class GameSpyProtocol2 : Inherits GameSpyProtocol
                     If cMaxPacket.EndsWith("\final\") Then
                         'gspy2 gives us npacket.current\final\, ex. 3.3\final\
                         'so we have to account for that and increase the length of the search
-                        sKeyValue = sKeyName & "." & nPackets & "\final\"
+                        sKeyValue = sKeyName & "." & pPackets & "\final\"
                         If cMaxPacket.EndsWith(sKeyValue) Then
-                            sBuffer.Append(cMaxPacket, 1, InStrRev(cMaxPacket, "\") - Len(sKeyValue))
+                            'up to the "\" before queryid, as for the other packets
+                            sBuffer.Append(cMaxPacket, 1, InStrRev(cMaxPacket, "\") - Len(sKeyValue) - 9)
                             bFoundOne = True
                         End If
                     Else
                         sKeyValue = sKeyName & "." & pPackets
                         If cMaxPacket.EndsWith(sKeyValue) Then
-                            sBuffer.Append(cMaxPacket, 1, InStrRev(cMaxPacket, "\") - Len(sKeyValue))
+                            sBuffer.Append(cMaxPacket, 1, InStrRev(cMaxPacket, "\") - 9)
                             bFoundOne = True
                         End If
                     End If
@@ -210,6 +211,8 @@ Public NotInheritable Class GameSpyProtocol2 : Inherits GameSpyProtocol
             Next
         End If
 
+        'return null if we got garbage
+        If sBuffer.Length = 0 Then Return Nothing
         Return sBuffer.ToString
 
     End Function
@@ -408,7 +411,7 @@ Public NotInheritable Class GameSpyProtocol4 : Inherits GameSpyProtocol
 
         If idxEnd > 0 Then
             'split each packet into its distinct fields
-            sSettings = Split(Mid(PACKET(nPassi1), 12, idxEnd - 1), Chr(0))
+            sSettings = Split(Mid(PACKET(nPassi1), 12, idxEnd - 12), Chr(0))
             Server.ServerName = FindKey(sSettings, "hostname", "", ChrW(10), True)
             Server.Map = FindKey(sSettings, "mapname", "", ChrW(10), True)
             'parse our info now

@@ -32,6 +32,7 @@ Public NotInheritable Class QuakeWorldProtocol : Inherits Quake2Protocol
                 'player name lines with spaces, reassemble here
                 sName = ""
                 For idx = 4 To sLine.Length - 3
+                    If idx > 4 Then sName = sName & " "
                     sName = sName & sLine(idx)
                 Next
                 sName = Replace(sName, """", "", 1)

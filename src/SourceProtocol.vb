@@ -107,6 +107,9 @@ Public NotInheritable Class SourceProtocol
 
             oDiscard = s.ReadInt
 
+            'The record holds no ping, so the player gets the ping of this reply.
+            sPlayerPing = CStr(lPing)
+
             f = Me.IsFriend(sPlayerName)
             If Not IsNothing(f) Then
                 iFriends = iFriends + 1
@@ -177,6 +180,7 @@ Public NotInheritable Class SourceProtocol
 
         'Even more erroneous prefix packets...
 
+        sPacketProcess = ""
         For i = 1 To PACKET.Count
             If DirectCast(PACKET(i), String).StartsWith("ÿÿÿÿE") Then
                 sPacketProcess = DirectCast(PACKET(i), String)

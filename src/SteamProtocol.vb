@@ -123,6 +123,9 @@ Public NotInheritable Class SteamProtocol
 
             Pr.IndexAdd()
 
+            'The record holds no ping, so the player gets the ping of this reply.
+            sPlayerPing = CStr(lPing)
+
             f = Me.IsFriend(sPlayerName)
 
             If Not IsNothing(f) Then

@@ -33,11 +33,12 @@ Public NotInheritable Class VentProtocol
             p.StartInfo.Arguments = "-a10 -c2 -t" & Server.ServerID & sVentPass
 
             p.Start()
+            ' Read before the wait: a child whose output fills the pipe waits for the reader.
+            sExec = p.StandardOutput.ReadToEnd
             p.WaitForExit()
 
             lPing = Environment.TickCount - iTicks
 
-            sExec = p.StandardOutput.ReadToEnd
             p.Close()
             p.Dispose()
 

@@ -164,6 +164,37 @@ Friend Module Helpers
     End Class
 
     ''' <summary>
+    ''' A UDP server on 127.0.0.1 that answers each datagram with the given packets, for replies
+    ''' that the stand-in server does not give.
+    ''' </summary>
+    Friend Class Replier
+        Implements IDisposable
+        Private Udp As UdpClient
+
+        Friend Sub New(ByVal Port As Integer, ByVal Packets() As String)
+            Udp = New UdpClient(New IPEndPoint(IPAddress.Loopback, Port))
+            Dim th As New Thread(Sub()
+                                     Dim From As New IPEndPoint(IPAddress.Any, 0)
+                                     Try
+                                         Do
+                                             Udp.Receive(From)
+                                             For Each p As String In Packets
+                                                 Udp.Send(Text.Encoding.GetEncoding(28591).GetBytes(p), p.Length, From)
+                                             Next
+                                         Loop
+                                     Catch ex As Exception
+                                     End Try
+                                 End Sub)
+            th.IsBackground = True
+            th.Start()
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            Udp.Close()
+        End Sub
+    End Class
+
+    ''' <summary>
     ''' The SMTP listener of the run, emptied of the messages of earlier tests.
     ''' </summary>
     Friend Function MailListener() As SmtpListener

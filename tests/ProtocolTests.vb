@@ -16,8 +16,8 @@ Public Class ProtocolTests
     <InlineData("Quake 3", "quake3", "dm6", True)>
     <InlineData("Quake 4", "quake4", "dm6", True)>
     <InlineData("Doom 3", "doom3", "dm6", True)>
-    <InlineData("Halo", "halo", "dm6", True)>
-    <InlineData("Painkiller", "halo2", "dm6", True)>
+    <InlineData("Halo", "halo", "dm6", False)>
+    <InlineData("Painkiller", "halo2", "dm6", False)>
     <InlineData("Half Life", "halflife", "dm6", True)>
     <InlineData("Test Source Game", "source", "dm6", True)>
     <InlineData("Counter-Strike: Source", "steam", "dm6", True)>
@@ -26,15 +26,20 @@ Public Class ProtocolTests
     <InlineData("Far Cry", "farcry", "dm6", True)>
     <InlineData("TeamSpeak", "teamspeak", "", True)>
     <InlineData("Ventrilo", "vent", "", True)>
-    Public Sub ProtocolReadsTheStandInServer(ByVal GameName As String, ByVal Protocol As String, ByVal Map As String, ByVal ListsPlayers As Boolean)
+    Public Sub ProtocolReadsTheStandInServer(ByVal GameName As String, ByVal Protocol As String, ByVal Map As String, ByVal PlayerPings As Boolean)
         Dim Port As Integer = FreePort()
         Dim Names As New List(Of String)
         Settings.Friends = New Collection
         AddFriend("alice")
         Settings.Ventrilo = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "VentStatus.exe")
 
-        Using gs As New GameServer(Protocol, Port, State("Bob", "Alice"))
+        Dim st As ServerState = State("Bob Lee", "Alice")
+        st.Latency = 20
+        Using gs As New GameServer(Protocol, Port, st)
             Dim s As clsServer = NewServer(GameName, Port)
+            ' Players with a ping of 0 count as bots. Each player here has a ping, from its record
+            ' or, where the record holds none, from the reply.
+            s.NoBots = True
             s.ServerProtocol.Query()
 
             Assert.Equal("Test Server", s.ServerName)
@@ -42,14 +47,13 @@ Public Class ProtocolTests
             Assert.Equal(2, s.Players)
             Assert.Equal(16, s.MaxPlayers)
             Assert.Equal(New String() {"Test Server", "2/16", Map}, New String() {s.LItem.SubItems(2).Text, s.LItem.SubItems(5).Text, s.LItem.SubItems(7).Text})
-            If ListsPlayers Then
-                For Each p As clsPlayer In s.PlayerList
-                    Names.Add(p.Name)
-                Next
-                Assert.Equal(New String() {"Bob", "Alice"}, Names.ToArray)
-                Assert.Equal(1, s.Friends)
-                Assert.Equal("1", s.LItem.SubItems(6).Text)
-            End If
+            For Each p As clsPlayer In s.PlayerList
+                Names.Add(p.Name)
+                Assert.True(p.Ping > 0 Or Not PlayerPings)
+            Next
+            Assert.Equal(New String() {"Bob Lee", "Alice"}, Names.ToArray)
+            Assert.Equal(1, s.Friends)
+            Assert.Equal("1", s.LItem.SubItems(6).Text)
         End Using
     End Sub
 
@@ -70,6 +74,48 @@ Public Class ProtocolTests
         Next
 
         Assert.Equal(New String() {"Test Server", "2/16", "N/A"}, New String() {s.LItem.SubItems(2).Text, s.LItem.SubItems(5).Text, s.LItem.SubItems(7).Text})
+    End Sub
+
+    ''' <summary>
+    ''' Replies that the stand-in does not give, packets split by "|": a GameSpy 2 reply in two
+    ''' packets, one without its queryid and final marker, and a Quake 4 reply without the marker
+    ''' before its rules, which then has no rules to read.
+    ''' </summary>
+    <Theory>
+    <InlineData("Unreal Tournament", "\hostname\Test Server\mapname\dm6\queryid\7.1|\numplayers\2\maxplayers\16\player_0\Bob\player_1\Alice\queryid\7.2\final\", 0, "Test Server", "2/16")>
+    <InlineData("Unreal Tournament", "\hostname\Test Server\mapname\dm6", 1, "", "")>
+    <InlineData("Quake 4", "ÿÿinfoResponse" & vbNullChar & "si_name" & vbNullChar & "Test Server", 0, "", "0/0")>
+    Public Sub ReplyIsReadWholeOrTimesOut(ByVal GameName As String, ByVal Packets As String, ByVal TimedOut As Integer, ByVal Name As String, ByVal Players As String)
+        Dim Port As Integer = FreePort()
+        Using r As New Replier(Port, Split(Packets, "|"))
+            Dim s As clsServer = NewServer(GameName, Port)
+            s.ServerProtocol.Query()
+
+            Assert.Equal(TimedOut, s.TimedOut)
+            Assert.Equal(New String() {Name, Players}, New String() {s.ServerName & "", s.LItem.SubItems(5).Text})
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' The Ventrilo status program's output for so many clients fills the pipe that it writes to.
+    ''' </summary>
+    <Fact>
+    Public Sub VentriloServerWithManyClientsIsRead()
+        Dim Port As Integer = FreePort()
+        Dim st As ServerState = State()
+        For i As Integer = 1 To 1200
+            st.Players.Add(New StubPlayer("Player" & i, 1, 50))
+        Next
+        Settings.Ventrilo = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "VentStatus.exe")
+
+        Using gs As New GameServer("vent", Port, st)
+            Dim s As clsServer = NewServer("Ventrilo", Port)
+            Dim th As New Thread(AddressOf s.ServerProtocol.Query)
+            th.IsBackground = True
+            th.Start()
+            Assert.True(th.Join(30000))
+            Assert.Equal(1200, s.PlayerList.Count)
+        End Using
     End Sub
 
     <Fact>

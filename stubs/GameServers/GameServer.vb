@@ -24,6 +24,8 @@ Public Class ServerState
     Public Password As String = ""
     ' While set, no query gets an answer.
     Public Silent As Boolean
+    ' Milliseconds that each UDP answer waits, as over a network.
+    Public Latency As Integer
 End Class
 
 Public Class GameServer
@@ -66,6 +68,7 @@ Public Class GameServer
             Try
                 Data = Udp.Receive(From)
                 If Not State.Silent Then
+                    Thread.Sleep(State.Latency)
                     For Each Reply As String In Answer(Latin1.GetString(Data))
                         Udp.Send(Latin1.GetBytes(Reply), Reply.Length, From)
                     Next
@@ -174,6 +177,8 @@ Public Class GameServer
             Case "vent"
                 s = "NAME: " & State.Name & vbCrLf & "MAXCLIENTS: " & State.MaxPlayers & vbCrLf & "CLIENTCOUNT: " & State.Players.Count & vbCrLf
                 For Each p In State.Players
+                    ' A datagram holds less than 64 KB, so a long list of clients goes in several.
+                    If s.Length > 60000 Then r.Add(s) : s = ""
                     s = s & "CLIENT: ADMIN=0,CID=0,PHAN=0,PING=" & p.Ping & ",SEC=" & p.Score & ",NAME=" & p.Name & ",COMM=" & vbCrLf
                 Next
                 r.Add(s)

@@ -23,7 +23,12 @@ Module VentStatus
         Try
             Udp.Client.ReceiveTimeout = 1000
             Udp.Send(Query, Query.Length, Target(0), CInt(Target(1)))
-            Console.Write(Text.Encoding.GetEncoding(28591).GetString(Udp.Receive(From)))
+            Dim Reply As String = Text.Encoding.GetEncoding(28591).GetString(Udp.Receive(From))
+            ' A long list of clients comes in several datagrams, until CLIENTCOUNT are there.
+            Do While (Reply.Length - Reply.Replace("CLIENT: ", "").Length) \ 8 < CInt(Split(Split(Reply, "CLIENTCOUNT: ")(1), vbCrLf)(0))
+                Reply = Reply & Text.Encoding.GetEncoding(28591).GetString(Udp.Receive(From))
+            Loop
+            Console.Write(Reply)
         Catch ex As Exception
             Console.Write("ERROR: no server answers at " & Target(0) & ":" & Target(1) & vbCrLf)
         End Try
