@@ -26,6 +26,8 @@ Public Class WebServer
     Private Sub onIncomingConnection(ByVal ar As IAsyncResult)
         Dim listener As Socket = ar.AsyncState
         Dim sock As Socket = listener.EndAccept(ar)
+        ' No request is served on the connection, so it is closed rather than left open.
+        sock.Close()
         ' The next accept is posted at once, so further connections keep being taken.
         listener.BeginAccept(AddressOf onIncomingConnection, listener)
     End Sub

@@ -10,6 +10,8 @@ Public Class classRCON
     Private _RCON_RequestID As Integer
 
     Private Buffer(4096) As Byte
+    ' Bytes of the next packets that a read brought in after the packet it returned.
+    Private Pending As Integer
 
     Public ReadOnly Property Connected() As Boolean
         Get
@@ -55,11 +57,14 @@ Public Class classRCON
 
     Public Function RCON_Connect(ByVal IP As String, ByVal Port As Integer) As Boolean
         Try
+            _Socket.Close()
+            Pending = 0
             _Socket = New Socket(AddressFamily.InterNetwork, SocketType.Stream, ProtocolType.Tcp)
             _Socket_EndPoint = New IPEndPoint(System.Net.IPAddress.Parse(IP), Port)
             _Socket.Connect(_Socket_EndPoint)
             Return True
         Catch ex As Exception
+            _Socket.Close()
             Return False
         End Try
     End Function
@@ -88,8 +93,7 @@ Public Class classRCON
             _String2(UBound(_String2)) = 0
             PacketLength = BitConverter.GetBytes(RequestID.Length + _Command.Length + _String1.Length + _String2.Length)
             Dim Param()() As Byte = {PacketLength, RequestID, _Command, _String1, _String2}
-            RCON_Socket_Send(CreateCommand(Param))
-            Return True
+            Return RCON_Socket_Send(CreateCommand(Param))
         Catch ex As Exception
 
         End Try
@@ -104,15 +108,24 @@ Public Class classRCON
             Dim data As String()
             Dim string1 As String
             Dim string2 As String
-            Dim BytesRead As Integer = _Socket.Receive(Buffer, 4096, SocketFlags.None)
+            Dim BytesRead As Integer = Pending
+            Dim Got As Integer = -1
+            ' One whole packet a call: reads until the buffer holds the length and that many bytes,
+            ' and keeps what follows for the next call, as a login's two answers come in one read.
+            Do While Got <> 0 And (BytesRead < 4 OrElse BytesRead < 4 + BitConverter.ToInt32(Buffer, 0))
+                Got = _Socket.Receive(Buffer, BytesRead, Buffer.Length - BytesRead, SocketFlags.None)
+                BytesRead += Got
+            Loop
             If n = 0 Then
                 PacketLength = BitConverter.ToInt32(Buffer, 0)
                 ID = BitConverter.ToInt32(Buffer, 4)
                 ServerDataResponseValue = BitConverter.ToInt32(Buffer, 8)
-                data = Split(System.Text.Encoding.ASCII.GetString(Buffer, 12, BytesRead - 12), vbNullChar)
+                data = Split(System.Text.Encoding.ASCII.GetString(Buffer, 12, Math.Min(BytesRead, 4 + PacketLength) - 12), vbNullChar)
             Else
                 data = Split(System.Text.Encoding.ASCII.GetString(Buffer, 0, BytesRead), vbNullChar)
             End If
+            Pending = Math.Max(BytesRead - 4 - PacketLength, 0)
+            Array.Copy(Buffer, BytesRead - Pending, Buffer, 0, Pending)
             string1 = string1 + data(0)
             string2 = string2 + data(1)
             Return New classRCON_Response(PacketLength, ID, ServerDataResponseValue, string1, string2)
@@ -125,6 +138,7 @@ Public Class classRCON
         Try
             If _Socket.Connected Then
                 _Socket.Send(Bytes)
+                Return True
             End If
         Catch ex As Exception
             Console.Write(ex.ToString)

@@ -18,22 +18,34 @@ Public Class ApiTests
             Dim Wrong As New classRCON
             Assert.True(Wrong.RCON_Connect("127.0.0.1", Port))
             Wrong.RCON_Send("guess", "", 3)
-            Assert.Equal(-1, Wrong.RCON_Receive.RequestID)
+            ' The login is answered by an empty response and the login's answer, in one read.
+            Assert.Equal(0, Receive(Wrong).Command)
+            Assert.Equal(-1, Receive(Wrong).RequestID)
             Wrong.RCON_Disconnect()
 
             Dim Rcon As New classRCON
             Assert.True(Rcon.RCON_Connect("127.0.0.1", Port))
             Rcon.RCON_Send("secret", "", 3)
-            Dim Reply As classRCON.classRCON_Response = Rcon.RCON_Receive
+            Assert.Equal(0, Receive(Rcon).Command)
+            Dim Reply As classRCON.classRCON_Response = Receive(Rcon)
             Assert.Equal(New Integer() {1, 2}, New Integer() {Reply.RequestID, Reply.Command})
             Rcon.RCON_Send("status", "", 2)
-            Reply = Rcon.RCON_Receive
+            Reply = Receive(Rcon)
             Assert.Equal(2, Reply.RequestID)
             Assert.Contains("map     : dm6", Reply.String1)
             Assert.Contains("""Bob"" 10 50", Reply.String1)
             Rcon.RCON_Disconnect()
         End Using
     End Sub
+
+    ''' <summary>
+    ''' The next response, which must come within 5 seconds.
+    ''' </summary>
+    Private Function Receive(ByVal Rcon As classRCON) As classRCON.classRCON_Response
+        Dim t As Tasks.Task(Of classRCON.classRCON_Response) = Tasks.Task.Run(Function() Rcon.RCON_Receive)
+        Assert.True(t.Wait(5000))
+        Return t.Result
+    End Function
 
     <Fact>
     Public Sub DecryptGivesBackWhatEncryptHid()

@@ -344,9 +344,10 @@ Public Class GameServer
             Text = Split(Latin1.GetString(Body, 8, Body.Length - 8), N)(0)
             If Kind = 3 Then
                 LoggedIn = (Text = State.Password)
-                SendRcon(Stream, IIf(LoggedIn, Id, -1), 2, "")
+                ' As a real server does: an empty response, then the login's answer, in one write.
+                Send(Stream, RconPacket(Id, 0, "") & RconPacket(IIf(LoggedIn, Id, -1), 2, ""))
             ElseIf Kind = 2 And LoggedIn Then
-                SendRcon(Stream, Id, 0, RconCommand(Text))
+                Send(Stream, RconPacket(Id, 0, RconCommand(Text)))
             Else
                 Exit Do
             End If
@@ -364,10 +365,10 @@ Public Class GameServer
         Return s
     End Function
 
-    Private Sub SendRcon(ByVal Stream As NetworkStream, ByVal Id As Integer, ByVal Kind As Integer, ByVal Text As String)
+    Private Function RconPacket(ByVal Id As Integer, ByVal Kind As Integer, ByVal Text As String) As String
         Dim Body As String = Bytes(BitConverter.GetBytes(Id)) & Bytes(BitConverter.GetBytes(Kind)) & Text & N & N
-        Send(Stream, Bytes(BitConverter.GetBytes(Body.Length)) & Body)
-    End Sub
+        Return Bytes(BitConverter.GetBytes(Body.Length)) & Body
+    End Function
 
     Private Shared Function ReadBytes(ByVal Stream As NetworkStream, ByVal Count As Integer) As Byte()
         Dim b(Count - 1) As Byte
