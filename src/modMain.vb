@@ -864,7 +864,7 @@ Module modMain
         Dim gp As New Process
 
         Select Case s.Game.Engine
-            Case clsGame.EnumEngine.Source
+            Case clsGame.EnumEngine.Source, clsGame.EnumEngine.Steam
                 Select Case s.Game.LaunchName
                     Case "css"
                         xArg = xArg & " -applaunch 240 +connect " & s.ServerID
@@ -872,6 +872,8 @@ Module modMain
                         xArg = xArg & " -applaunch 320 +connect " & s.ServerID
                     Case "dods"
                         xArg = xArg & " -applaunch 30 +connect " & s.ServerID
+                    Case Else
+                        xArg = xArg & " +connect " & s.ServerID
                 End Select
             Case clsGame.EnumEngine.GameSpy, clsGame.EnumEngine.GameSpy2, clsGame.EnumEngine.GameSpy3, clsGame.EnumEngine.GameSpy4
 
@@ -1122,7 +1124,7 @@ Module modMain
         ' The stack is read at fixed depths counted from this function as frame 0. Calling it
         ' through another wrapper, or changing what calls it, shifts every index and changes the
         ' result.
-        If st.FrameCount >= 15 Then
+        If st.FrameCount > 15 Then
             If st.GetFrame(15).GetMethod.Name <> "WmSysCommand" Then
                 ' When shutting down the system, this is what the stack looks like
                 ' Win32Helpers.StopWindows -> SendMessage -> User32!SendMessageTimeout -> CallWindowProc ->  MainModule.WndProc -> MainModule.WmQueryEndSession

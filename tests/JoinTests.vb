@@ -76,7 +76,8 @@ Public Class JoinTests
     <InlineData("Battlefield 2", False, "-x -custom +joinServer 127.0.0.1 +port 14567")>
     <InlineData("Vietcong 2", False, "-x -custom +join 127.0.0.1 14567")>
     <InlineData("Unreal Tournament", False, "-x -custom 127.0.0.1:14567")>
-    <InlineData("Test Source Game", False, "-x -custom -applaunch 240 +connect 127.0.0.1:14567")>
+    <InlineData("Counter-Strike: Source", False, "-x -custom -applaunch 240 +connect 127.0.0.1:14567")>
+    <InlineData("Counter Strike 1.6 Steam", False, "-x -custom +connect 127.0.0.1:14567")>
     <InlineData("TeamSpeak", False, "-x -custom 127.0.0.1:14567/nickname=Nick?loginname=me?password=pw?channel=Lobby?")>
     <InlineData("Ventrilo", False, "-x -custom")>
     <InlineData("Quake 3", False, "-x -custom +connect 127.0.0.1:14567")>
