@@ -20,7 +20,8 @@ Public Class frmEmailSettings
     Private Sub cmdSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdSave.Click
 
 
-        ' When notifications are disabled, no field is checked before saving.
+        ' When notifications are disabled, no field is checked before saving, and a port that is
+        ' not a number is kept as 0.
         If CheckFields(False) = False Then Exit Sub
 
         'save settings
@@ -28,7 +29,7 @@ Public Class frmEmailSettings
         SaveSetting(APPNAME, "Email", "Enable", chkEnable.Checked.ToString)
         SaveSetting(APPNAME, "Email", "To", txtTo.Text)
         SaveSetting(APPNAME, "Email", "SMTP", txtSMTP.Text)
-        SaveSetting(APPNAME, "Email", "Port", txtPort.Text)
+        SaveSetting(APPNAME, "Email", "Port", CStr(Val(txtPort.Text)))
         SaveSetting(APPNAME, "Email", "Freq", cmbSendRepeat.Text)
 
         SaveSetting(APPNAME, "Email", "Timeouts", txtTimeOuts.Value.ToString)
@@ -36,7 +37,7 @@ Public Class frmEmailSettings
         'save the settings to the object
         Settings.EmailTimeouts = txtTimeOuts.Text
         Settings.EmailEnable = chkEnable.Checked
-        Settings.EmailPort = CInt(txtPort.Text)
+        Settings.EmailPort = Val(txtPort.Text)
         Settings.EmailSMTP = txtSMTP.Text
         Settings.EmailTo = txtTo.Text
         Settings.EmailRepeat = cmbSendRepeat.Text
@@ -105,12 +106,12 @@ Public Class frmEmailSettings
 
     ''' <summary>
     ''' Returns True only when every check passes, since each Exit Function returns the default
-    ''' False. Checks run only when notifications are enabled and force is False, so
-    ''' CheckFields(True) always returns True.
+    ''' False. Checks run when notifications are enabled, or always when force is True, as for
+    ''' the test message.
     ''' </summary>
     Private Function CheckFields(ByVal force As Boolean) As Boolean
         'check ALL fields
-        If chkEnable.Checked = True And force = False Then
+        If chkEnable.Checked = True Or force = True Then
             If txtTimeOuts.Text.Length = 0 Then
                 MessageBox.Show("PLease specify number of timeouts.", "Aborted", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 txtTimeOuts.Focus()

@@ -77,6 +77,18 @@ Public Class EmailTests
     End Sub
 
     <Fact>
+    Public Sub SaveWithNotificationsOffKeepsAPortThatIsNoNumberAsZero()
+        OpenWindow(Sub()
+                       Form.chkEnable.Checked = False
+                       Form.txtPort.Text = ""
+                   End Sub)
+        Form.Invoke(Sub() Form.cmdSave.PerformClick())
+
+        Assert.True(FormThread.Join(5000))
+        Assert.Equal(New Object() {False, 0, "0"}, New Object() {Settings.EmailEnable, Settings.EmailPort, GetSetting(APPNAME, "Email", "Port")})
+    End Sub
+
+    <Fact>
     Public Sub TestSendsTheTestMessage()
         Dim Mail As SmtpListener = MailListener()
         OpenWindow(Sub()
