@@ -109,8 +109,15 @@ Public NotInheritable Class clsServers
 
         doc.AppendChild(Cnode)
 
-        ' The old file is removed first. With an empty list nothing is written, so saving no
-        ' servers leaves no file at all.
+        ' The list is written beside the old file first, so a failed write keeps the old file. With
+        ' an empty list nothing is written, so saving no servers leaves no file at all.
+        Try
+            If pServers.Count > 0 Then doc.Save(Path & ".new")
+        Catch e3 As Exception
+            MsgBox("Unable to save servers!")
+            Exit Sub
+        End Try
+
         If Dir(Path) <> "" Then
             Try
                 Kill(Path)
@@ -119,12 +126,7 @@ Public NotInheritable Class clsServers
                 Exit Sub
             End Try
         End If
-
-        Try
-            If pServers.Count > 0 Then doc.Save(Path)
-        Catch e3 As Exception
-            MsgBox("Unable to save servers!")
-        End Try
+        If pServers.Count > 0 Then Rename(Path & ".new", Path)
     End Sub
 
 
