@@ -1,5 +1,5 @@
 Public NotInheritable Class clsAudioPlayer
-    Private colQueue As New Queue
+    Private colQueue As Queue = Queue.Synchronized(New Queue)
     Private LastPlayed As Long
     Private LastFile As String = "none"
     Private TH As New Threading.Thread(AddressOf CheckQueue)

@@ -38,7 +38,8 @@ Public NotInheritable Class clsSlider
 
     End Class
 
-    Private msgQueue As Queue = New Queue
+    ' Callers queue on their own threads while Display takes from it.
+    Private msgQueue As Queue = System.Collections.Queue.Synchronized(New Queue)
 
     Public Sub Queue(ByVal title As String, ByVal text As String, Optional ByVal server As clsServer = Nothing)
         Dim msg As clsMessage = New clsMessage
