@@ -23,10 +23,12 @@ Module VentStatus
         Try
             Udp.Client.ReceiveTimeout = 1000
             Udp.Send(Query, Query.Length, Target(0), CInt(Target(1)))
-            Dim Reply As String = Text.Encoding.GetEncoding(28591).GetString(Udp.Receive(From))
+            Dim Latin1 As Text.Encoding = Text.Encoding.GetEncoding(28591)
+            Dim Reply As String = Latin1.GetString(Udp.Receive(From))
+            Dim Count As Integer = CInt(Split(Split(Reply, "CLIENTCOUNT: ")(1), vbCrLf)(0))
             ' A long list of clients comes in several datagrams, until CLIENTCOUNT are there.
-            Do While (Reply.Length - Reply.Replace("CLIENT: ", "").Length) \ 8 < CInt(Split(Split(Reply, "CLIENTCOUNT: ")(1), vbCrLf)(0))
-                Reply = Reply & Text.Encoding.GetEncoding(28591).GetString(Udp.Receive(From))
+            Do While UBound(Split(Reply, "CLIENT: ")) < Count
+                Reply = Reply & Latin1.GetString(Udp.Receive(From))
             Loop
             Console.Write(Reply)
         Catch ex As Exception
