@@ -90,7 +90,7 @@ Module modMain
     ''' <summary>
     ''' True when the foreground window covers the whole screen it is on.
     ''' </summary>
-    Private Function FullscrenWindowExists() As Boolean
+    Private Function FullscreenWindowExists() As Boolean
         Dim hWnd As IntPtr = GetForegroundWindow()
         Dim r As RECT
         If hWnd.Equals(IntPtr.Zero) OrElse Not GetWindowRect(hWnd, r) Then Return False
@@ -204,8 +204,7 @@ Module modMain
     ''' </summary>
     Public Sub DumpPacket(ByVal filename As String, ByVal dumpdata As Object)
         ' Open the file above, create a new file if one does not exist
-        Dim enc As Encoding = Encoding.Default
-        Dim sw As New IO.StreamWriter(filename, False, enc)
+        Dim sw As New IO.StreamWriter(filename, False, Encoding.Default)
         sw.Write(dumpdata)
         sw.Flush()
         sw.Close()
@@ -564,7 +563,7 @@ Module modMain
         WriteNode = xmlFiles.CreateElement("GamePaths")
 
         For i = 1 To Games.Count
-            g = CType(Games.Item(i), clsGame)
+            g = Games.Item(i)
             ' Elements are named by position. Only GameName ties an entry back to a game on load.
             Node = xmlFiles.CreateElement("G" & CStr(i))
             Node.Attributes.Append(CreateElement(xmlFiles, "GameName", g.GameName))
@@ -678,7 +677,6 @@ Module modMain
     ''' Removes every character below code 32, such as tab, CR and LF. All others pass through.
     ''' </summary>
     Public Function StripLow(ByVal s As String) As String
-        Dim strOutput As String
         Dim i As Integer
         Dim strTemp As New System.Text.StringBuilder
 
@@ -686,9 +684,7 @@ Module modMain
             If AscW(Mid(s, i, 1)) >= 32 Then strTemp.Append(Mid(s, i, 1))
         Next
 
-        strOutput = strTemp.ToString
-
-        StripLow = strOutput
+        StripLow = strTemp.ToString
 
     End Function
 
@@ -825,7 +821,7 @@ Module modMain
     End Function
 
     Public Function GameRunning() As Boolean
-        Return FullscrenWindowExists()
+        Return FullscreenWindowExists()
     End Function
 
     ''' <summary>
@@ -834,7 +830,7 @@ Module modMain
     ''' </summary>
     Public Sub StartGame(ByVal s As clsServer)
         If Len(s.Game.GamePath) = 0 Then
-            MsgBox("The location to " & s.Game.GameName & " is not configured!", 48)
+            MsgBox("The location to " & s.Game.GameName & " is not configured!", MsgBoxStyle.Exclamation)
             Exit Sub
         End If
 
@@ -922,7 +918,7 @@ Module modMain
         Catch ex As Exception
             ' A failed start only shows a message. Nothing is logged, and the queue has already
             ' been cleared.
-            MsgBox("Error while attempting to start the application", 48)
+            MsgBox("Error while attempting to start the application", MsgBoxStyle.Exclamation)
         End Try
 
 
@@ -1082,13 +1078,11 @@ Module modMain
     ''' round trip through these two functions.
     ''' </summary>
     Public Function EncodeString(ByVal s As String) As Byte()
-        Dim enc As Encoding = Encoding.Default
-        Return enc.GetBytes(s)
+        Return Encoding.Default.GetBytes(s)
     End Function
 
     Public Function DecodeString(ByVal b() As Byte) As String
-        Dim enc As Encoding = Encoding.Default
-        Return enc.GetString(b)
+        Return Encoding.Default.GetString(b)
     End Function
 
 #End Region
@@ -1134,11 +1128,9 @@ Module modMain
 
         ' On Windows XP, windows will now call UnloadMode.TaskManager when using the Task Manager.
         ' If this is the case, then check the stack
-        Dim st2 As System.Diagnostics.StackTrace = New System.Diagnostics.StackTrace(True)
         ' Frame 8 names the message call that led to the close. Only the three names below are
         ' recognised; any other name yields Unknown.
-        Dim stackFrame As System.Diagnostics.StackFrame = st2.GetFrame(8)
-        Dim stackText As String = stackFrame.GetMethod.Name.ToString
+        Dim stackText As String = st.GetFrame(8).GetMethod.Name
 
         ' QueryUnloadMode.CodeCall = .Unload() or .Close() used (.Close likely implicity calls .Unload()
         If stackText = "SendMessage" Then
