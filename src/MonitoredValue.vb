@@ -112,15 +112,15 @@ Public Class MonitoredValue
 
     Public Function GetData(ByVal doc As Xml.XmlDocument) As Xml.XmlElement
         Dim e As Xml.XmlElement = doc.CreateElement("PARAM")
-        e.Attributes.Append(CreateElement(doc, "ComparisonType", CInt(eComparisonType).ToString))
-        e.Attributes.Append(CreateElement(doc, "ParamName", sParamName))
-        e.Attributes.Append(CreateElement(doc, "ValueName", sValueName))
-        e.Attributes.Append(CreateElement(doc, "Email", bEmail.ToString))
-        e.Attributes.Append(CreateElement(doc, "Audio", bAudio.ToString))
-        e.Attributes.Append(CreateElement(doc, "Visual", bVisual.ToString))
+        e.Attributes.Append(CreateAttribute(doc, "ComparisonType", CInt(eComparisonType).ToString))
+        e.Attributes.Append(CreateAttribute(doc, "ParamName", sParamName))
+        e.Attributes.Append(CreateAttribute(doc, "ValueName", sValueName))
+        e.Attributes.Append(CreateAttribute(doc, "Email", bEmail.ToString))
+        e.Attributes.Append(CreateAttribute(doc, "Audio", bAudio.ToString))
+        e.Attributes.Append(CreateAttribute(doc, "Visual", bVisual.ToString))
         ' AudioFile must not be Nothing here, since ToString is called on it. An empty string is
         ' fine.
-        e.Attributes.Append(CreateElement(doc, "AudioFile", sAudioFile.ToString))
+        e.Attributes.Append(CreateAttribute(doc, "AudioFile", sAudioFile.ToString))
         Return e
     End Function
 

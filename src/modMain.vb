@@ -416,13 +416,13 @@ Module modMain
             ' carries no data.
             Node = xmlFiles.CreateElement("F" & CStr(f.ID))
             ' CStr of a Boolean writes "True" or "False", which CBool reads back on load.
-            Node.Attributes.Append(CreateElement(xmlFiles, "CaseSensitive", CStr(f.CaseSensitive)))
-            Node.Attributes.Append(CreateElement(xmlFiles, "ID", CStr(f.ID)))
-            Node.Attributes.Append(CreateElement(xmlFiles, "FriendName", f.FriendName))
-            Node.Attributes.Append(CreateElement(xmlFiles, "PartialMatch", CStr(f.PartialMatch)))
-            Node.Attributes.Append(CreateElement(xmlFiles, "AudioFile", f.AudioFile))
-            Node.Attributes.Append(CreateElement(xmlFiles, "UseColor", f.UseColor.ToString))
-            Node.Attributes.Append(CreateElement(xmlFiles, "FriendColor", f.FriendColor.ToString))
+            Node.Attributes.Append(CreateAttribute(xmlFiles, "CaseSensitive", CStr(f.CaseSensitive)))
+            Node.Attributes.Append(CreateAttribute(xmlFiles, "ID", CStr(f.ID)))
+            Node.Attributes.Append(CreateAttribute(xmlFiles, "FriendName", f.FriendName))
+            Node.Attributes.Append(CreateAttribute(xmlFiles, "PartialMatch", CStr(f.PartialMatch)))
+            Node.Attributes.Append(CreateAttribute(xmlFiles, "AudioFile", f.AudioFile))
+            Node.Attributes.Append(CreateAttribute(xmlFiles, "UseColor", f.UseColor.ToString))
+            Node.Attributes.Append(CreateAttribute(xmlFiles, "FriendColor", f.FriendColor.ToString))
 
             WriteNode.AppendChild(Node)
         Next i
@@ -483,12 +483,12 @@ Module modMain
             f = CType(Settings.FavMaps(i), clsMap)
 
             Node = xmlFiles.CreateElement("M" & CStr(f.ID))
-            Node.Attributes.Append(CreateElement(xmlFiles, "Game", f.Game))
-            Node.Attributes.Append(CreateElement(xmlFiles, "CaseSensitive", CStr(f.CaseSensitive)))
-            Node.Attributes.Append(CreateElement(xmlFiles, "ID", CStr(f.ID)))
-            Node.Attributes.Append(CreateElement(xmlFiles, "Map", f.Map))
-            Node.Attributes.Append(CreateElement(xmlFiles, "PartialMatch", CStr(f.PartialMatch)))
-            Node.Attributes.Append(CreateElement(xmlFiles, "AudioFile", f.AudioFile))
+            Node.Attributes.Append(CreateAttribute(xmlFiles, "Game", f.Game))
+            Node.Attributes.Append(CreateAttribute(xmlFiles, "CaseSensitive", CStr(f.CaseSensitive)))
+            Node.Attributes.Append(CreateAttribute(xmlFiles, "ID", CStr(f.ID)))
+            Node.Attributes.Append(CreateAttribute(xmlFiles, "Map", f.Map))
+            Node.Attributes.Append(CreateAttribute(xmlFiles, "PartialMatch", CStr(f.PartialMatch)))
+            Node.Attributes.Append(CreateAttribute(xmlFiles, "AudioFile", f.AudioFile))
 
             WriteNode.AppendChild(Node)
         Next i
@@ -566,9 +566,9 @@ Module modMain
             g = Games.Item(i)
             ' Elements are named by position. Only GameName ties an entry back to a game on load.
             Node = xmlFiles.CreateElement("G" & CStr(i))
-            Node.Attributes.Append(CreateElement(xmlFiles, "GameName", g.GameName))
-            Node.Attributes.Append(CreateElement(xmlFiles, "GamePath", g.GamePath))
-            Node.Attributes.Append(CreateElement(xmlFiles, "GameParams", g.GameParams))
+            Node.Attributes.Append(CreateAttribute(xmlFiles, "GameName", g.GameName))
+            Node.Attributes.Append(CreateAttribute(xmlFiles, "GamePath", g.GamePath))
+            Node.Attributes.Append(CreateAttribute(xmlFiles, "GameParams", g.GameParams))
 
 
             WriteNode.AppendChild(Node)
@@ -726,10 +726,9 @@ Module modMain
     End Function
 
     ''' <summary>
-    ''' Despite the name, this builds an attribute, not an element. The attribute is owned by doc
-    ''' but not yet attached to any node.
+    ''' The attribute is owned by doc but not yet attached to any node.
     ''' </summary>
-    Public Function CreateElement(ByVal doc As XmlDocument, ByVal s As String, ByVal value As String) As XmlAttribute
+    Public Function CreateAttribute(ByVal doc As XmlDocument, ByVal s As String, ByVal value As String) As XmlAttribute
         Dim a As XmlAttribute = doc.CreateAttribute(s)
         a.Value = value
         Return a
