@@ -18,7 +18,7 @@ Public NotInheritable Class Doom3Protocol : Inherits GameProtocol
                         ' "\". With no Chr(1), the reply keeps its nulls.
                         cLoop = InStr(sOutString, Chr(1))
                         If cLoop > 0 Then
-                            sOutString = Mid(Replace(sOutString, Chr(0), "\"), cLoop + 1)
+                            sOutString = Mid(Replace(sOutString, vbNullChar, "\"), cLoop + 1)
                         End If
                         GetVitals()
                         GetPlayers()
@@ -167,14 +167,14 @@ Public NotInheritable Class Quake4Protocol : Inherits GameProtocol
         ' The rule block lies between the first null-2-null marker and the next triple null. For
         ' example, a marker at 10 and an end at 50 give Mid(s, 13, 37). Without a marker the end
         ' is searched from the start, and no rules are read.
-        lcIndex1 = InStr(sOutString, Chr(0) & Chr(2) & Chr(0))
-        lcIndex2 = InStr(lcIndex1 + 1, sOutString, Chr(0) & Chr(0) & Chr(0))
+        lcIndex1 = InStr(sOutString, vbNullChar & Chr(2) & vbNullChar)
+        lcIndex2 = InStr(lcIndex1 + 1, sOutString, vbNullChar & vbNullChar & vbNullChar)
         If lcIndex1 > 0 And lcIndex2 > 0 Then
             destStr = Mid(sOutString, (lcIndex1 + 3), (lcIndex2 - lcIndex1 - 3))
         End If
 
         Dim lstRules() As String
-        lstRules = Split(destStr, Chr(0))
+        lstRules = Split(destStr, vbNullChar)
 
         Server.ServerName = StripCodes(FindKey(lstRules, "si_name"), "^")
         Server.Map = FindKey(lstRules, "si_map")
@@ -198,7 +198,7 @@ Public NotInheritable Class Quake4Protocol : Inherits GameProtocol
 
         ' The search starts at position 32, so a triple null in the first 31 characters is
         ' ignored. Player records begin right after the one found.
-        lstID = InStr(32, sOutString, Chr(0) & Chr(0) & Chr(0))
+        lstID = InStr(32, sOutString, vbNullChar & vbNullChar & vbNullChar)
         If lstID <= 0 Then Exit Sub
 
         Dim rawName As String
@@ -466,8 +466,8 @@ Public NotInheritable Class HalfLifeProtocol : Inherits GameProtocol
 
     Sub New(ByVal s As clsServer)
         MyBase.New(s)
-        QueryString.Add("ÿÿÿÿinfostring" & Chr(10))
-        QueryString.Add("ÿÿÿÿplayers" & Chr(10))
+        QueryString.Add("ÿÿÿÿinfostring" & vbLf)
+        QueryString.Add("ÿÿÿÿplayers" & vbLf)
     End Sub
     Public Overrides Sub Query()
         Dim i As Integer
@@ -516,7 +516,7 @@ Public NotInheritable Class HalfLifeProtocol : Inherits GameProtocol
         rawName = Mid(rawName, 7)
 
         Dim lastPos As Integer
-        lastPos = InStr(1, rawName, Chr(0))
+        lastPos = InStr(1, rawName, vbNullChar)
         Dim numPlayers As Integer = 1
         While lastPos > 0
             sName = Mid(rawName, numPlayers + 1, (lastPos - numPlayers - 1))
@@ -525,7 +525,7 @@ Public NotInheritable Class HalfLifeProtocol : Inherits GameProtocol
             sPing = lPing
 
             numPlayers = lastPos + 9
-            lastPos = InStr(numPlayers, rawName, Chr(0))
+            lastPos = InStr(numPlayers, rawName, vbNullChar)
 
             wFriend = IsFriend(sName)
             If Not IsNothing(wFriend) Then
@@ -625,7 +625,7 @@ Public Class HaloProtocol : Inherits GameProtocol
         End If
 
         Dim lstRules() As String
-        lstRules = Split(rawName, Chr(0))
+        lstRules = Split(rawName, vbNullChar)
 
         Dim stopID As Integer
 
@@ -656,7 +656,7 @@ Public Class HaloProtocol : Inherits GameProtocol
 
     Protected NotOverridable Overrides Sub GetVitals()
         Dim lstRules() As String
-        lstRules = Split(sOutString, Chr(0))
+        lstRules = Split(sOutString, vbNullChar)
 
         Server.ServerName = FindKey(lstRules, "hostname")
         Server.Map = FindKey(lstRules, "mapname")
@@ -701,7 +701,7 @@ Public NotInheritable Class HaloProtocol2 : Inherits HaloProtocol
         End If
 
         Dim lstRules() As String
-        lstRules = Split(rawName, Chr(0))
+        lstRules = Split(rawName, vbNullChar)
 
         Dim stopID As Integer
 
@@ -789,7 +789,7 @@ Public NotInheritable Class FCProtocol : Inherits GameProtocol
         ' c marks the start of the current name. At a null outside a name, the text from c is
         ' taken as the name, and an empty one is skipped.
         For d = 1 To bigAssString.Length
-            If Mid(bigAssString, d, 1) = Chr(0) Then
+            If Mid(bigAssString, d, 1) = vbNullChar Then
                 If Not inName Then
                     inName = True
                     sName = Mid(bigAssString, c, d - c)
@@ -810,7 +810,7 @@ Public NotInheritable Class FCProtocol : Inherits GameProtocol
                 ' ping is at b+6, and the next name starts at b+14. For example, b = 20 gives the
                 ' clan at 22, the ping at 26 and the next name at 34. The For step then resumes at
                 ' b+15.
-                b = InStr(d, bigAssString, Chr(0))
+                b = InStr(d, bigAssString, vbNullChar)
 
                 sPing = Mid(bigAssString, (b + 6), 1)
                 sClan = Mid(bigAssString, (b + 2), 1)
@@ -850,14 +850,14 @@ Public NotInheritable Class FCProtocol : Inherits GameProtocol
             vitalString = PACKET.Item(cLoop)
 
             If Mid(vitalString, 5, 1) = "S" Then
-                lstRules = Split(vitalString, Chr(0))
+                lstRules = Split(vitalString, vbNullChar)
                 ' The server name is field 4 and the map is field 7 of the null-split status
                 ' reply.
                 Server.ServerName = StripCodes(lstRules(4), "$")
                 Server.Map = StripCodes(lstRules(7), "$")
             ElseIf Mid(vitalString, 5, 1) = "R" Then
                 ' Rule pairs start at character 7 of the rules reply.
-                lstRules = Split(Mid(vitalString, 7), Chr(0))
+                lstRules = Split(Mid(vitalString, 7), vbNullChar)
                 Server.SettingList = lstRules
                 ' Max players is twice the team limit, so 8 gives 16. A missing key reads as 0.
                 Server.MaxPlayers = CInt(FindKey(lstRules, "gr_maxteamlimit", "0")) * 2

@@ -117,7 +117,7 @@ Public Class GameProtocol
                     Return False
                 End Try
                 Data = DecodeString(b)
-                ds = Data.Trim(ChrW(0))
+                ds = Data.Trim(vbNullChar)
                 PACKET.Add(ds)
             End If
 

@@ -114,13 +114,13 @@ Public Class GameSpyProtocol : Inherits GameProtocol
         'in an ideal world our total would match up with players much better instead of
         'all this string churn  but it is what it is
         For Cnt = 0 To Server.Players - 1
-            sName = FindKey(Server.SettingList, "playername_" & Cnt, "", ChrW(10), False)
-            If sName.Length = 0 Then sName = FindKey(Server.SettingList, "player_" & Cnt, "", ChrW(10), False)
-            sPing = FindKey(Server.SettingList, "ping_" & Cnt, "", ChrW(10), False)
+            sName = FindKey(Server.SettingList, "playername_" & Cnt, "", vbLf, False)
+            If sName.Length = 0 Then sName = FindKey(Server.SettingList, "player_" & Cnt, "", vbLf, False)
+            sPing = FindKey(Server.SettingList, "ping_" & Cnt, "", vbLf, False)
             If sPing.Length = 0 Then sPing = "0"
-            sScore = FindKey(Server.SettingList, "score_" & Cnt, "", ChrW(10), False)
+            sScore = FindKey(Server.SettingList, "score_" & Cnt, "", vbLf, False)
             If sScore.Length = 0 Then
-                sScore = FindKey(Server.SettingList, "frags_" & Cnt, "", ChrW(10), False)
+                sScore = FindKey(Server.SettingList, "frags_" & Cnt, "", vbLf, False)
                 If sScore.Length = 0 Then sScore = "0"
             End If
             oFriend = IsFriend(sName)
@@ -141,10 +141,10 @@ Public Class GameSpyProtocol : Inherits GameProtocol
         Dim sFields() As String
         sFields = Split(sOutString, "\")
 
-        Server.ServerName = FindKey(sFields, "hostname", "", ChrW(10), False)
-        Server.Map = FindKey(sFields, "mapname", "", ChrW(10), False)
-        Server.MaxPlayers = CInt(FindKey(sFields, "maxplayers", "0", ChrW(10), False))
-        Server.Players = CInt(FindKey(sFields, "numplayers", "0", ChrW(10), False))
+        Server.ServerName = FindKey(sFields, "hostname", "", vbLf, False)
+        Server.Map = FindKey(sFields, "mapname", "", vbLf, False)
+        Server.MaxPlayers = CInt(FindKey(sFields, "maxplayers", "0", vbLf, False))
+        Server.Players = CInt(FindKey(sFields, "numplayers", "0", vbLf, False))
         'important to save off the reference because Find_Key returns a byref copy to the array
         Server.SettingList = sFields
         MyBase.GetVitals()
@@ -270,12 +270,12 @@ Public NotInheritable Class GameSpyProtocol4 : Inherits GameSpyProtocol
 
         For Cnt = 1 To PACKET.Count
             Threading.Thread.Sleep(0)
-            idxStart = InStr(PACKET(Cnt), "player_" & Chr(0))
+            idxStart = InStr(PACKET(Cnt), "player_" & vbNullChar)
             If idxStart > 0 Then
                 'offset start by attribute name +1
                 idxStart = idxStart + 9
-                If Mid(PACKET(Cnt), idxStart, 1) = Chr(0) Then Exit Sub
-                idxEnd = InStr(idxStart, PACKET(Cnt), Chr(0) & Chr(0))
+                If Mid(PACKET(Cnt), idxStart, 1) = vbNullChar Then Exit Sub
+                idxEnd = InStr(idxStart, PACKET(Cnt), vbNullChar & vbNullChar)
                 If idxEnd = 0 Then
                     nLen = Len(PACKET(Cnt))
                 Else
@@ -286,7 +286,7 @@ Public NotInheritable Class GameSpyProtocol4 : Inherits GameSpyProtocol
                 'gs4 packs players together in order so we can use the indent
                 'to identify the various players on a server
                 ss = Mid(PACKET(Cnt), idxStart, nLen)
-                sAttrList = Split(ss, Chr(0))
+                sAttrList = Split(ss, vbNullChar)
                 indents = Asc(Mid(PACKET(Cnt), idxStart - 1, 1)) + 1
                 'split out attribute list
                 For i = 0 To sAttrList.Length - 1
@@ -324,16 +324,16 @@ Public NotInheritable Class GameSpyProtocol4 : Inherits GameSpyProtocol
 
             For Cnt = 1 To PACKET.Count
                 Threading.Thread.Sleep(0)
-                idxStart = InStr(PACKET(Cnt), "score_" & Chr(0))
+                idxStart = InStr(PACKET(Cnt), "score_" & vbNullChar)
                 If idxStart > 0 Then
                     'offset start by attribute name +1
                     idxStart = idxStart + 8
-                    idxEnd = InStr(idxStart, PACKET(Cnt), Chr(0) & Chr(0))
+                    idxEnd = InStr(idxStart, PACKET(Cnt), vbNullChar & vbNullChar)
                     If idxEnd = 0 Then idxEnd = Len(CStr(PACKET(Cnt)))
                     nLen = idxEnd - idxStart
                     If nLen <= 0 Then Exit For
                     ss = Mid(PACKET(Cnt), idxStart, nLen)
-                    sAttr = Split(ss, Chr(0))
+                    sAttr = Split(ss, vbNullChar)
                     For i = 0 To sAttr.Length - 1
                         Threading.Thread.Sleep(0)
                         'get attr
@@ -350,16 +350,16 @@ Public NotInheritable Class GameSpyProtocol4 : Inherits GameSpyProtocol
 
             For Cnt = 1 To PACKET.Count
                 Threading.Thread.Sleep(0)
-                idxStart = InStr(PACKET(Cnt), "ping_" & Chr(0))
+                idxStart = InStr(PACKET(Cnt), "ping_" & vbNullChar)
                 If idxStart > 0 Then
                     'offset start by attribute name +1
                     idxStart = idxStart + 7
-                    idxEnd = InStr(idxStart, PACKET(Cnt), Chr(0) & Chr(0))
+                    idxEnd = InStr(idxStart, PACKET(Cnt), vbNullChar & vbNullChar)
                     If idxEnd = 0 Then idxEnd = Len(CStr(PACKET(Cnt)))
                     nLen = idxEnd - idxStart
                     If nLen <= 0 Then Exit For
                     ss = Mid(PACKET(Cnt), idxStart, nLen)
-                    sAttr = Split(ss, Chr(0))
+                    sAttr = Split(ss, vbNullChar)
                     For i = 0 To sAttr.Length - 1
                         Threading.Thread.Sleep(0)
                         'get attr
@@ -393,7 +393,7 @@ Public NotInheritable Class GameSpyProtocol4 : Inherits GameSpyProtocol
         ' if we can't find it, return
         For i = 1 To PACKET.Count
             Threading.Thread.Sleep(0)
-            If InStr(CStr(PACKET(i)), "hostname" & Chr(0)) > 0 Then
+            If InStr(CStr(PACKET(i)), "hostname" & vbNullChar) > 0 Then
                 nPassi1 = i
                 Exit For
             End If
@@ -406,17 +406,17 @@ Public NotInheritable Class GameSpyProtocol4 : Inherits GameSpyProtocol
             idxEnd = Len(PACKET(nPassi1))
         Else
             'to the end of the next name or 2 nulls
-            idxEnd = InStr(12, PACKET(nPassi1), Chr(0) & Chr(0))
+            idxEnd = InStr(12, PACKET(nPassi1), vbNullChar & vbNullChar)
         End If
 
         If idxEnd > 0 Then
             'split each packet into its distinct fields
-            sSettings = Split(Mid(PACKET(nPassi1), 12, idxEnd - 12), Chr(0))
-            Server.ServerName = FindKey(sSettings, "hostname", "", ChrW(10), True)
-            Server.Map = FindKey(sSettings, "mapname", "", ChrW(10), True)
+            sSettings = Split(Mid(PACKET(nPassi1), 12, idxEnd - 12), vbNullChar)
+            Server.ServerName = FindKey(sSettings, "hostname", "", vbLf, True)
+            Server.Map = FindKey(sSettings, "mapname", "", vbLf, True)
             'parse our info now
-            Server.MaxPlayers = CInt(FindKey(sSettings, "maxplayers", "0", ChrW(10), False))
-            Server.Players = CInt(FindKey(sSettings, "numplayers", "0", ChrW(10), False))
+            Server.MaxPlayers = CInt(FindKey(sSettings, "maxplayers", "0", vbLf, False))
+            Server.Players = CInt(FindKey(sSettings, "numplayers", "0", vbLf, False))
         End If
 
         'important for internal mapping

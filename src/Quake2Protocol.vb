@@ -79,18 +79,18 @@ Public Class Quake2Protocol : Inherits GameProtocol
 
         sFields = Split(sOutString, "\")
 
-        sSomeField = FindKey(sFields, "hostname", "", ChrW(10), False)
+        sSomeField = FindKey(sFields, "hostname", "", vbLf, False)
         If sSomeField.Length = 0 Then
-            Server.ServerName = FindKey(sFields, "sv_hostname", "", ChrW(10), False)
+            Server.ServerName = FindKey(sFields, "sv_hostname", "", vbLf, False)
         Else
             Server.ServerName = sSomeField
         End If
-        Server.Map = FindKey(sFields, "mapname", "", ChrW(10), False)
-        sSomeField = FindKey(sFields, "sv_maxclients", "-1", ChrW(10), False)
+        Server.Map = FindKey(sFields, "mapname", "", vbLf, False)
+        sSomeField = FindKey(sFields, "sv_maxclients", "-1", vbLf, False)
         If sSomeField = "-1" Then
-            sSomeField = FindKey(sFields, "maxplayers", "-1", ChrW(10), False)
+            sSomeField = FindKey(sFields, "maxplayers", "-1", vbLf, False)
             If sSomeField = "-1" Then
-                Server.MaxPlayers = CInt(FindKey(sFields, "maxclients", "0", ChrW(10), False))
+                Server.MaxPlayers = CInt(FindKey(sFields, "maxclients", "0", vbLf, False))
             Else
                 Server.MaxPlayers = CInt(sSomeField)
             End If

@@ -41,9 +41,9 @@ Public Class clsStringProcessor
     Public Function ReadString() As String
         Dim l As Integer
         Dim Temp As String
-        ' InStr returns an absolute position. Example: for "ab" & Chr(0) & "cd" at index 1, l is
+        ' InStr returns an absolute position. Example: for "ab" & vbNullChar & "cd" at index 1, l is
         ' 3, the field is "ab" and the index moves to 4.
-        l = InStr(lIndex, sBUFFER, Chr(0))
+        l = InStr(lIndex, sBUFFER, vbNullChar)
         If l = 1 Then
             'First character is an empty string terminator
             lIndex += 1
