@@ -46,7 +46,7 @@ Public NotInheritable Class Doom3Protocol : Inherits GameProtocol
 
     Protected Overrides Sub GetPlayers()
         Dim lstID As Integer
-        Dim aChar As Integer, aChar2 As Integer
+        Dim pingLow As Integer, pingHigh As Integer
         Dim wFriend As clsFriend
         Dim friendcount As Integer
         Dim bFriend As Boolean
@@ -55,7 +55,7 @@ Public NotInheritable Class Doom3Protocol : Inherits GameProtocol
         Dim aPlayer As clsPlayer
 
         Dim rawName As String
-        Dim dataDir As String
+        Dim sScore As String
         Dim pos As Integer
 
         Server.PlayerList = Nothing
@@ -67,7 +67,7 @@ Public NotInheritable Class Doom3Protocol : Inherits GameProtocol
         If lstID <= 0 Then Exit Sub
         rawName = Mid(sOutString, lstID + 2)
 
-        dataDir = "0"
+        sScore = "0"
 
         'loop thorugh until no more "\" are found (end of packet reached)
         pos = 0
@@ -85,11 +85,11 @@ Public NotInheritable Class Doom3Protocol : Inherits GameProtocol
             ' The ping is two bytes, low byte first, in header characters 3 and 4. For example,
             ' codes 44 and 1 give 1*256+44 = 300. A high byte that was null now reads as "\", so
             ' it is reset to zero.
-            aChar = Asc(Mid(rawName, pos - 5, 1))
-            aChar2 = Asc(Mid(rawName, pos - 4, 1))
-            If ChrW(aChar2) = "\" Then aChar2 = 0
+            pingLow = Asc(Mid(rawName, pos - 5, 1))
+            pingHigh = Asc(Mid(rawName, pos - 4, 1))
+            If ChrW(pingHigh) = "\" Then pingHigh = 0
 
-            sPing = aChar2 * 256 + aChar
+            sPing = pingHigh * 256 + pingLow
 
             wFriend = IsFriend(sName)
             If Not IsNothing(wFriend) Then
@@ -104,7 +104,7 @@ Public NotInheritable Class Doom3Protocol : Inherits GameProtocol
             ' A zero ping counts as a bot. Such players are left out only when NoBots is set, but
             ' they still advance friendcount and playercount, so player numbers can have gaps.
             If CInt(sPing) > 0 Or Not Server.NoBots Then
-                aPlayer = New clsPlayer(playercount, sName, sPing, dataDir, bFriend, wFriend)
+                aPlayer = New clsPlayer(playercount, sName, sPing, sScore, bFriend, wFriend)
                 Server.PlayerList.Add(aPlayer)
             End If
 
@@ -190,7 +190,7 @@ Public NotInheritable Class Quake4Protocol : Inherits GameProtocol
         Dim friendcount As Integer
         Dim bFriend As Boolean
         Dim playercount As Integer
-        Dim sName, sPing, sClan As String
+        Dim sName, sScore, sClan As String
         Dim aPlayer As clsPlayer
 
         Server.PlayerList = Nothing
@@ -206,19 +206,18 @@ Public NotInheritable Class Quake4Protocol : Inherits GameProtocol
         rawName = Mid(sOutString, (lstID + 3))
 
         Dim tagStore As New clsStringProcessor(rawName)
-        Dim tmpID As String
-        Dim dataDir As String
+        Dim sPing As String
         playercount = 0
-        ' The reads must follow the record layout in this order: short ID, one skipped byte,
+        ' The reads must follow the record layout in this order: short ping, one skipped byte,
         ' integer, name, clan. The loop always reads at least one record and stops only at EOF
         ' after a whole record.
         Do
-            tmpID = tagStore.ReadShort.ToString
+            sPing = tagStore.ReadShort.ToString
             tagStore.ReadByte()
-            dataDir = tagStore.ReadInt.ToString
+            tagStore.ReadInt()
             sName = tagStore.ReadString
             sClan = tagStore.ReadString
-            sPing = "0"
+            sScore = "0"
 
             wFriend = IsFriend(sName)
             If Not IsNothing(wFriend) Then
@@ -232,7 +231,7 @@ Public NotInheritable Class Quake4Protocol : Inherits GameProtocol
 
             ' Records with an empty name still advance playercount but are not listed.
             If sName <> "" Then
-                aPlayer = New clsPlayer(playercount, sName, tmpID, sPing, bFriend, wFriend)
+                aPlayer = New clsPlayer(playercount, sName, sPing, sScore, bFriend, wFriend)
                 Server.PlayerList.Add(aPlayer)
             End If
             If tagStore.EOF Then Exit Do
@@ -301,7 +300,7 @@ Public NotInheritable Class MOHProtocol : Inherits GameProtocol
 
         Dim arString() As String
         Dim i As Integer
-        Dim dataDir As String
+        Dim sScore As String
 
         arString = Split(bigAssString, vbLf)
         ' The setting keeps only the value before the first line feed. For example, "30" & vbLf &
@@ -329,7 +328,7 @@ Public NotInheritable Class MOHProtocol : Inherits GameProtocol
 
             If CInt(sPing) > 0 Or Not Server.NoBots Then
                 ' The player number is the line index, so skipped bots leave gaps.
-                aPlayer = New clsPlayer(i, sName, sPing, dataDir, bFriend, wFriend)
+                aPlayer = New clsPlayer(i, sName, sPing, sScore, bFriend, wFriend)
                 Server.PlayerList.Add(aPlayer)
             End If
 
@@ -383,11 +382,11 @@ Public NotInheritable Class RVSProtocol : Inherits GameProtocol
         Dim bFriend As Boolean
         Dim playercount As Integer
         Dim sName, sTemp As String
-        Dim sPing, sClan As String
+        Dim sPing, sScore As String
         Dim aPlayer As clsPlayer
         Dim temp() As String
 
-        Dim lstPlayers(), lstPings(), lstClans() As String
+        Dim lstPlayers(), lstPings(), lstScores() As String
 
         Server.PlayerList = New Collection
 
@@ -395,11 +394,11 @@ Public NotInheritable Class RVSProtocol : Inherits GameProtocol
         temp = Split(sOutString, "¶")
         lstPlayers = Split(Mid(temp(8), 2), "/")
         lstPings = Split(Mid(temp(10), 2), "/")
-        lstClans = Split(Mid(temp(11), 2), "/")
+        lstScores = Split(Mid(temp(11), 2), "/")
         For lstID = 1 To UBound(lstPlayers)
             sName = lstPlayers(lstID)
             sPing = lstPings(lstID)
-            sClan = lstClans(lstID)
+            sScore = lstScores(lstID)
             wFriend = IsFriend(sName)
             If Not IsNothing(wFriend) Then
                 friendcount += 1
@@ -408,7 +407,7 @@ Public NotInheritable Class RVSProtocol : Inherits GameProtocol
                 bFriend = False
             End If
             If CInt(sPing) > 0 Or Not Server.NoBots Then
-                aPlayer = New clsPlayer(lstID, sName, sPing, sClan, bFriend, wFriend)
+                aPlayer = New clsPlayer(lstID, sName, sPing, sScore, bFriend, wFriend)
                 Server.PlayerList.Add(aPlayer)
             End If
         Next
@@ -495,7 +494,7 @@ Public NotInheritable Class HalfLifeProtocol : Inherits GameProtocol
         Dim bFriend As Boolean
         Dim playercount As Integer
         Dim sName, sTemp As String
-        Dim sPing, sClan As String
+        Dim sPing, sScore As String
         Dim aPlayer As clsPlayer
 
         Server.PlayerList = New Collection
@@ -510,8 +509,8 @@ Public NotInheritable Class HalfLifeProtocol : Inherits GameProtocol
         End If
 
         ' Past the prefix, each record is one leading character, the name up to a null, and eight
-        ' more characters. sClan takes the code of the first character after the null. For
-        ' example, a null at 6 gives name characters 2-5, sClan from 7, and the next name starting
+        ' more characters. sScore takes the code of the first character after the null. For
+        ' example, a null at 6 gives name characters 2-5, sScore from 7, and the next name starting
         ' at 16.
         rawName = Mid(rawName, 7)
 
@@ -520,7 +519,7 @@ Public NotInheritable Class HalfLifeProtocol : Inherits GameProtocol
         Dim numPlayers As Integer = 1
         While lastPos > 0
             sName = Mid(rawName, numPlayers + 1, (lastPos - numPlayers - 1))
-            sClan = AscW(Mid(rawName, lastPos + 1, 1))
+            sScore = AscW(Mid(rawName, lastPos + 1, 1))
             ' The record holds no ping, so the player gets the ping of this reply.
             sPing = lPing
 
@@ -536,7 +535,7 @@ Public NotInheritable Class HalfLifeProtocol : Inherits GameProtocol
             End If
 
             If CInt(sPing) > 0 Or Not Server.NoBots Then
-                aPlayer = New clsPlayer(Server.PlayerList.Count + 1, sName, sPing, sClan, bFriend, wFriend)
+                aPlayer = New clsPlayer(Server.PlayerList.Count + 1, sName, sPing, sScore, bFriend, wFriend)
                 Server.PlayerList.Add(aPlayer)
             End If
         End While
@@ -608,7 +607,7 @@ Public Class HaloProtocol : Inherits GameProtocol
         Dim bFriend As Boolean
         Dim playercount As Integer
         Dim sName As String
-        Dim sPing As String
+        Dim sScore As String
         Dim sClan As String
         Dim aPlayer As clsPlayer
         Dim rawName As String
@@ -635,10 +634,10 @@ Public Class HaloProtocol : Inherits GameProtocol
         For counter = 5 To stopID Step 4
             If lstRules(counter) = "" Then Exit For
             sName = lstRules(counter)
-            sPing = lstRules(counter + 1)
+            sScore = lstRules(counter + 1)
             ' Non-numeric values become "0" so CInt below does not fail.
-            If Not IsNumeric(sPing) Then
-                sPing = "0"
+            If Not IsNumeric(sScore) Then
+                sScore = "0"
             End If
             wFriend = IsFriend(sName)
             If Not IsNothing(wFriend) Then
@@ -647,7 +646,7 @@ Public Class HaloProtocol : Inherits GameProtocol
             Else
                 bFriend = False
             End If
-            aPlayer = New clsPlayer(Server.PlayerList.Count + 1, sName, 0, CInt(sPing), bFriend, wFriend)
+            aPlayer = New clsPlayer(Server.PlayerList.Count + 1, sName, 0, CInt(sScore), bFriend, wFriend)
             Server.PlayerList.Add(aPlayer)
         Next
         Server.Players = Server.PlayerList.Count
@@ -687,7 +686,7 @@ Public NotInheritable Class HaloProtocol2 : Inherits HaloProtocol
         Dim bFriend As Boolean
         Dim playercount As Integer
         Dim sName As String
-        Dim sPing As String
+        Dim sScore As String
         Dim sClan As String
         Dim aPlayer As clsPlayer
         Dim rawName As String
@@ -711,7 +710,7 @@ Public NotInheritable Class HaloProtocol2 : Inherits HaloProtocol
         For counter = 6 To stopID Step 5
             If lstRules(counter) = "" Then Exit For
             sName = lstRules(counter)
-            sPing = lstRules(counter + 1)
+            sScore = lstRules(counter + 1)
 
             wFriend = IsFriend(sName)
             If Not IsNothing(wFriend) Then
@@ -720,7 +719,7 @@ Public NotInheritable Class HaloProtocol2 : Inherits HaloProtocol
             Else
                 bFriend = False
             End If
-            aPlayer = New clsPlayer(Server.PlayerList.Count + 1, sName, 0, CInt(sPing), bFriend, wFriend)
+            aPlayer = New clsPlayer(Server.PlayerList.Count + 1, sName, 0, CInt(sScore), bFriend, wFriend)
             Server.PlayerList.Add(aPlayer)
         Next
         Server.Players = Server.PlayerList.Count
@@ -763,7 +762,7 @@ Public NotInheritable Class FCProtocol : Inherits GameProtocol
         Dim bFriend As Boolean
         Dim playercount As Integer
         Dim sName, sTemp As String
-        Dim sPing, sClan As String
+        Dim sPing, sScore As String
         Dim aPlayer As clsPlayer
         Dim bigAssString As String
         Dim lstRules() As String
@@ -806,14 +805,14 @@ Public NotInheritable Class FCProtocol : Inherits GameProtocol
             End If
 
             If inName Then
-                ' b is the null after the name's terminator. The clan is the character at b+2, the
+                ' b is the null after the name's terminator. The score is the character at b+2, the
                 ' ping is at b+6, and the next name starts at b+14. For example, b = 20 gives the
-                ' clan at 22, the ping at 26 and the next name at 34. The For step then resumes at
+                ' score at 22, the ping at 26 and the next name at 34. The For step then resumes at
                 ' b+15.
                 b = InStr(d, bigAssString, vbNullChar)
 
                 sPing = Mid(bigAssString, (b + 6), 1)
-                sClan = Mid(bigAssString, (b + 2), 1)
+                sScore = Mid(bigAssString, (b + 2), 1)
                 If b > 0 Then
                     d = b + 14
                     c = d
@@ -822,7 +821,7 @@ Public NotInheritable Class FCProtocol : Inherits GameProtocol
 
                 sName = StripCodes(sName, "$")
                 sPing = AscW(sPing)
-                sClan = AscW(sClan)
+                sScore = AscW(sScore)
 
                 wFriend = IsFriend(sName)
                 If Not IsNothing(wFriend) Then
@@ -833,7 +832,7 @@ Public NotInheritable Class FCProtocol : Inherits GameProtocol
                 End If
 
                 If CInt(sPing) > 0 Or Not Server.NoBots Then
-                    aPlayer = New clsPlayer(Server.PlayerList.Count + 1, sName, CInt(sPing), CInt(sClan), bFriend, wFriend)
+                    aPlayer = New clsPlayer(Server.PlayerList.Count + 1, sName, CInt(sPing), CInt(sScore), bFriend, wFriend)
                     Server.PlayerList.Add(aPlayer)
                 End If
             End If

@@ -27,8 +27,8 @@ Public NotInheritable Class QuakeWorldProtocol : Inherits Quake2Protocol
             Dim sLine() As String = Split(Fields(Cnt), " ")
             If sLine.Length >= 4 Then
                 Dim nPlayerNum As Int32 = CInt(sLine(0))
-                Dim sPlayerRate As String = sLine(3)
-                Dim sPingTime As String = sLine(1)
+                Dim sPing As String = sLine(3)
+                Dim sScore As String = sLine(1)
                 'player name lines with spaces, reassemble here
                 sName = ""
                 For idx = 4 To sLine.Length - 3
@@ -43,7 +43,7 @@ Public NotInheritable Class QuakeWorldProtocol : Inherits Quake2Protocol
                 Else
                     bFriend = False
                 End If
-                oPlayer = New clsPlayer(nPlayerNum, sName, CInt(sPlayerRate), CInt(sPingTime), bFriend, oFriend)
+                oPlayer = New clsPlayer(nPlayerNum, sName, CInt(sPing), CInt(sScore), bFriend, oFriend)
                 Server.PlayerList.Add(oPlayer)
             End If
         Next

@@ -44,7 +44,7 @@ Public NotInheritable Class SourceProtocol
         Dim sPlayerName As String
         Dim sPacketProcess As String
         Dim sPlayerPing As String
-        Dim sPlayerID As String
+        Dim sPlayerScore As String
         Dim p As clsPlayer
         Dim s As clsStringProcessor
         Dim oDiscard As Object
@@ -103,7 +103,7 @@ Public NotInheritable Class SourceProtocol
             sPlayerName = StringHack(s.ReadString)
 
             ' player "score" -- commonly the number of times a player has killed or been killed.
-            sPlayerID = CStr(s.ReadInt)
+            sPlayerScore = CStr(s.ReadInt)
 
             oDiscard = s.ReadInt
 
@@ -118,7 +118,7 @@ Public NotInheritable Class SourceProtocol
                 isFriend = False
             End If
 
-            p = New clsPlayer(Server.PlayerList.Count + 1, sPlayerName, CInt(sPlayerPing), CInt(sPlayerID), isFriend, f)
+            p = New clsPlayer(Server.PlayerList.Count + 1, sPlayerName, CInt(sPlayerPing), CInt(sPlayerScore), isFriend, f)
             Server.PlayerList.Add(p)
         Next
         Server.Players = Server.PlayerList.Count

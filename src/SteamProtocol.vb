@@ -78,7 +78,7 @@ Public NotInheritable Class SteamProtocol
         Dim count As Integer
         Dim f As clsFriend
         Dim isFriend As Boolean
-        Dim sPlayerID As String
+        Dim sPlayerScore As String
 
         Server.PlayerList = New Collection
 
@@ -105,7 +105,7 @@ Public NotInheritable Class SteamProtocol
 
             sPlayerName = Pr.ReadString
 
-            sPlayerID = CStr(Pr.ReadByte)
+            sPlayerScore = CStr(Pr.ReadByte)
 
 
             'This one is always 0, as there is only one "instance"
@@ -138,7 +138,7 @@ Public NotInheritable Class SteamProtocol
             'No need to add bots...Should slow things down a little
 
             If (CInt(sPlayerPing) > 0) Or Server.NoBots = False Then
-                p = New clsPlayer(Server.PlayerList.Count + 1, sPlayerName, CInt(sPlayerPing), CInt(sPlayerID), isFriend, f)
+                p = New clsPlayer(Server.PlayerList.Count + 1, sPlayerName, CInt(sPlayerPing), CInt(sPlayerScore), isFriend, f)
                 Server.PlayerList.Add(p)
             End If
 
