@@ -4,7 +4,7 @@ Public NotInheritable Class Doom3Protocol : Inherits GameProtocol
         QueryString.Add("ÿÿgetInfo" & Chr(0) & Chr(0) & Chr(0) & Chr(0) & Chr(0))
     End Sub
     Public Overrides Sub Query()
-        Dim i, cLoop As Integer
+        Dim i, infoStart As Integer
         SyncLock sserver
             ' The first reply that yields text updates the server and leaves, which also releases
             ' the lock. After QueryRetry failed attempts, or none when QueryRetry is 0 or less, a
@@ -16,9 +16,9 @@ Public NotInheritable Class Doom3Protocol : Inherits GameProtocol
                         ' Replacing one character with one character keeps the length, so the
                         ' Chr(1) position found in the raw reply still holds after nulls become
                         ' "\". With no Chr(1), the reply keeps its nulls.
-                        cLoop = InStr(sOutString, Chr(1))
-                        If cLoop > 0 Then
-                            sOutString = Mid(Replace(sOutString, vbNullChar, "\"), cLoop + 1)
+                        infoStart = InStr(sOutString, Chr(1))
+                        If infoStart > 0 Then
+                            sOutString = Mid(Replace(sOutString, vbNullChar, "\"), infoStart + 1)
                         End If
                         GetVitals()
                         GetPlayers()
@@ -45,7 +45,7 @@ Public NotInheritable Class Doom3Protocol : Inherits GameProtocol
     End Sub
 
     Protected Overrides Sub GetPlayers()
-        Dim lstID As Integer
+        Dim idx As Integer
         Dim pingLow As Integer, pingHigh As Integer
         Dim wFriend As clsFriend
         Dim friendcount As Integer
@@ -54,7 +54,7 @@ Public NotInheritable Class Doom3Protocol : Inherits GameProtocol
         Dim sName, sPing, sClan As String
         Dim aPlayer As clsPlayer
 
-        Dim rawName As String
+        Dim playerData As String
         Dim sScore As String
         Dim pos As Integer
 
@@ -63,9 +63,9 @@ Public NotInheritable Class Doom3Protocol : Inherits GameProtocol
 
         ' Nulls were rewritten to "\" in Query, so three in a row end the rule list. The player
         ' block starts at the third one, which also acts as the first record's leading separator.
-        lstID = InStr(sOutString, Chr(92) & Chr(92) & Chr(92))
-        If lstID <= 0 Then Exit Sub
-        rawName = Mid(sOutString, lstID + 2)
+        idx = InStr(sOutString, Chr(92) & Chr(92) & Chr(92))
+        If idx <= 0 Then Exit Sub
+        playerData = Mid(sOutString, idx + 2)
 
         sScore = "0"
 
@@ -74,19 +74,19 @@ Public NotInheritable Class Doom3Protocol : Inherits GameProtocol
         ' Each record is an 8-character header that starts at the previous name's terminator,
         ' followed by the name up to the next "\". The first pass skips characters 1-8 and reads
         ' the name from character 9.
-        While pos < (rawName.Length)
+        While pos < (playerData.Length)
             pos += 8
-            lstID = InStr(pos + 1, rawName, Chr(92))
+            idx = InStr(pos + 1, playerData, Chr(92))
 
-            If lstID <= 0 Then Exit While
+            If idx <= 0 Then Exit While
 
-            sName = Mid(rawName, pos + 1, lstID - pos - 1)
+            sName = Mid(playerData, pos + 1, idx - pos - 1)
 
             ' The ping is two bytes, low byte first, in header characters 3 and 4. For example,
             ' codes 44 and 1 give 1*256+44 = 300. A high byte that was null now reads as "\", so
             ' it is reset to zero.
-            pingLow = Asc(Mid(rawName, pos - 5, 1))
-            pingHigh = Asc(Mid(rawName, pos - 4, 1))
+            pingLow = Asc(Mid(playerData, pos - 5, 1))
+            pingHigh = Asc(Mid(playerData, pos - 4, 1))
             If ChrW(pingHigh) = "\" Then pingHigh = 0
 
             sPing = pingHigh * 256 + pingLow
@@ -109,9 +109,9 @@ Public NotInheritable Class Doom3Protocol : Inherits GameProtocol
             End If
 
             ' The next header begins at this name's terminator.
-            pos = lstID - 1
+            pos = idx - 1
             'loop until we get to the very end of string
-            If pos >= rawName.Length Then Exit While
+            If pos >= playerData.Length Then Exit While
         End While
 
 
@@ -161,20 +161,20 @@ Public NotInheritable Class Quake4Protocol : Inherits GameProtocol
     End Sub
 
     Protected Overrides Sub GetVitals()
-        Dim lcIndex1, lcIndex2 As Integer
-        Dim destStr As String
+        Dim ruleStart, ruleEnd As Integer
+        Dim ruleBlock As String
 
         ' The rule block lies between the first null-2-null marker and the next triple null. For
         ' example, a marker at 10 and an end at 50 give Mid(s, 13, 37). Without a marker the end
         ' is searched from the start, and no rules are read.
-        lcIndex1 = InStr(sOutString, vbNullChar & Chr(2) & vbNullChar)
-        lcIndex2 = InStr(lcIndex1 + 1, sOutString, vbNullChar & vbNullChar & vbNullChar)
-        If lcIndex1 > 0 And lcIndex2 > 0 Then
-            destStr = Mid(sOutString, (lcIndex1 + 3), (lcIndex2 - lcIndex1 - 3))
+        ruleStart = InStr(sOutString, vbNullChar & Chr(2) & vbNullChar)
+        ruleEnd = InStr(ruleStart + 1, sOutString, vbNullChar & vbNullChar & vbNullChar)
+        If ruleStart > 0 And ruleEnd > 0 Then
+            ruleBlock = Mid(sOutString, (ruleStart + 3), (ruleEnd - ruleStart - 3))
         End If
 
         Dim lstRules() As String
-        lstRules = Split(destStr, vbNullChar)
+        lstRules = Split(ruleBlock, vbNullChar)
 
         Server.ServerName = StripCodes(FindKey(lstRules, "si_name"), "^")
         Server.Map = FindKey(lstRules, "si_map")
@@ -185,7 +185,7 @@ Public NotInheritable Class Quake4Protocol : Inherits GameProtocol
     End Sub
 
     Protected Overrides Sub GetPlayers()
-        Dim lstID As Integer
+        Dim idx As Integer
         Dim wFriend As clsFriend
         Dim friendcount As Integer
         Dim bFriend As Boolean
@@ -198,25 +198,25 @@ Public NotInheritable Class Quake4Protocol : Inherits GameProtocol
 
         ' The search starts at position 32, so a triple null in the first 31 characters is
         ' ignored. Player records begin right after the one found.
-        lstID = InStr(32, sOutString, vbNullChar & vbNullChar & vbNullChar)
-        If lstID <= 0 Then Exit Sub
+        idx = InStr(32, sOutString, vbNullChar & vbNullChar & vbNullChar)
+        If idx <= 0 Then Exit Sub
 
-        Dim rawName As String
+        Dim playerData As String
 
-        rawName = Mid(sOutString, (lstID + 3))
+        playerData = Mid(sOutString, (idx + 3))
 
-        Dim tagStore As New clsStringProcessor(rawName)
+        Dim reader As New clsStringProcessor(playerData)
         Dim sPing As String
         playercount = 0
         ' The reads must follow the record layout in this order: short ping, one skipped byte,
         ' integer, name, clan. The loop always reads at least one record and stops only at EOF
         ' after a whole record.
         Do
-            sPing = tagStore.ReadShort.ToString
-            tagStore.ReadByte()
-            tagStore.ReadInt()
-            sName = tagStore.ReadString
-            sClan = tagStore.ReadString
+            sPing = reader.ReadShort.ToString
+            reader.ReadByte()
+            reader.ReadInt()
+            sName = reader.ReadString
+            sClan = reader.ReadString
             sScore = "0"
 
             wFriend = IsFriend(sName)
@@ -234,7 +234,7 @@ Public NotInheritable Class Quake4Protocol : Inherits GameProtocol
                 aPlayer = New clsPlayer(playercount, sName, sPing, sScore, bFriend, wFriend)
                 Server.PlayerList.Add(aPlayer)
             End If
-            If tagStore.EOF Then Exit Do
+            If reader.EOF Then Exit Do
         Loop
 
         Server.Players = Server.PlayerList.Count
@@ -283,7 +283,7 @@ Public NotInheritable Class MOHProtocol : Inherits GameProtocol
     End Sub
 
     Protected Overrides Sub GetPlayers()
-        Dim lstID As Integer
+        Dim idx As Integer
         Dim wFriend As clsFriend
         Dim friendcount As Integer
         Dim bFriend As Boolean
@@ -292,32 +292,29 @@ Public NotInheritable Class MOHProtocol : Inherits GameProtocol
         Dim aPlayer As clsPlayer
 
         Server.PlayerList = New Collection
-        Dim bigAssString As String
+        Dim lastField As String
         ' The last "\" field holds the final rule's value followed by the player lines, separated
         ' by line feeds. GetVitals must run first to fill SettingList.
-        bigAssString = Server.SettingList(Server.SettingList.Length - 1)
-        If bigAssString.Length = 0 Then Exit Sub
+        lastField = Server.SettingList(Server.SettingList.Length - 1)
+        If lastField.Length = 0 Then Exit Sub
 
-        Dim arString() As String
+        Dim playerLines() As String
         Dim i As Integer
         Dim sScore As String
 
-        arString = Split(bigAssString, vbLf)
+        playerLines = Split(lastField, vbLf)
         ' The setting keeps only the value before the first line feed. For example, "30" & vbLf &
         ' "12 ""Bob""" leaves "30".
-        Server.SettingList(Server.SettingList.Length - 1) = arString(0)
-        Dim bigAssString2 As String
+        Server.SettingList(Server.SettingList.Length - 1) = playerLines(0)
 
-        For i = 1 To arString.Length - 1
+        For i = 1 To playerLines.Length - 1
             ' A player line is a number, a space and the quoted name. The first line with no
             ' space, such as the empty text after a final line feed, ends the list.
-            lstID = InStr(arString(i), " ")
-            If lstID <= 0 Then Exit For
+            idx = InStr(playerLines(i), " ")
+            If idx <= 0 Then Exit For
 
-            bigAssString = Mid(arString(i), 1, lstID - 1)
-            bigAssString2 = Replace(Mid(arString(i), (lstID + 1)), """", "")
-            sName = bigAssString2
-            sPing = bigAssString
+            sName = Replace(Mid(playerLines(i), (idx + 1)), """", "")
+            sPing = Mid(playerLines(i), 1, idx - 1)
             wFriend = IsFriend(sName)
             If Not IsNothing(wFriend) Then
                 friendcount += 1
@@ -376,7 +373,7 @@ Public NotInheritable Class RVSProtocol : Inherits GameProtocol
         End SyncLock
     End Sub
     Protected Overrides Sub GetPlayers()
-        Dim lstID As Integer
+        Dim i As Integer
         Dim wFriend As clsFriend
         Dim friendcount As Integer
         Dim bFriend As Boolean
@@ -395,10 +392,10 @@ Public NotInheritable Class RVSProtocol : Inherits GameProtocol
         lstPlayers = Split(Mid(temp(8), 2), "/")
         lstPings = Split(Mid(temp(10), 2), "/")
         lstScores = Split(Mid(temp(11), 2), "/")
-        For lstID = 1 To UBound(lstPlayers)
-            sName = lstPlayers(lstID)
-            sPing = lstPings(lstID)
-            sScore = lstScores(lstID)
+        For i = 1 To UBound(lstPlayers)
+            sName = lstPlayers(i)
+            sPing = lstPings(i)
+            sScore = lstScores(i)
             wFriend = IsFriend(sName)
             If Not IsNothing(wFriend) Then
                 friendcount += 1
@@ -407,7 +404,7 @@ Public NotInheritable Class RVSProtocol : Inherits GameProtocol
                 bFriend = False
             End If
             If CInt(sPing) > 0 Or Not Server.NoBots Then
-                aPlayer = New clsPlayer(lstID, sName, sPing, sScore, bFriend, wFriend)
+                aPlayer = New clsPlayer(i, sName, sPing, sScore, bFriend, wFriend)
                 Server.PlayerList.Add(aPlayer)
             End If
         Next
@@ -499,11 +496,11 @@ Public NotInheritable Class HalfLifeProtocol : Inherits GameProtocol
 
         Server.PlayerList = New Collection
         Dim bigAssString As String
-        Dim rawName As String
+        Dim playerData As String
         If Left(PACKET.Item(1), 10).StartsWith("ÿÿÿÿD") Then
-            rawName = PACKET.Item(1)
+            playerData = PACKET.Item(1)
         ElseIf Left(PACKET.Item(2), 10).StartsWith("ÿÿÿÿD") Then
-            rawName = PACKET.Item(2)
+            playerData = PACKET.Item(2)
         Else
             Exit Sub
         End If
@@ -512,19 +509,19 @@ Public NotInheritable Class HalfLifeProtocol : Inherits GameProtocol
         ' more characters. sScore takes the code of the first character after the null. For
         ' example, a null at 6 gives name characters 2-5, sScore from 7, and the next name starting
         ' at 16.
-        rawName = Mid(rawName, 7)
+        playerData = Mid(playerData, 7)
 
         Dim lastPos As Integer
-        lastPos = InStr(1, rawName, vbNullChar)
-        Dim numPlayers As Integer = 1
+        lastPos = InStr(1, playerData, vbNullChar)
+        Dim recordStart As Integer = 1
         While lastPos > 0
-            sName = Mid(rawName, numPlayers + 1, (lastPos - numPlayers - 1))
-            sScore = AscW(Mid(rawName, lastPos + 1, 1))
+            sName = Mid(playerData, recordStart + 1, (lastPos - recordStart - 1))
+            sScore = AscW(Mid(playerData, lastPos + 1, 1))
             ' The record holds no ping, so the player gets the ping of this reply.
             sPing = lPing
 
-            numPlayers = lastPos + 9
-            lastPos = InStr(numPlayers, rawName, vbNullChar)
+            recordStart = lastPos + 9
+            lastPos = InStr(recordStart, playerData, vbNullChar)
 
             wFriend = IsFriend(sName)
             If Not IsNothing(wFriend) Then
@@ -545,11 +542,11 @@ Public NotInheritable Class HalfLifeProtocol : Inherits GameProtocol
     End Sub
 
     Protected Overrides Sub GetVitals()
-        Dim rawName As String
+        Dim infoData As String
         If (PACKET.Item(1)).StartsWith("ÿÿÿÿinfostringresponse") Then
-            rawName = PACKET.Item(1)
+            infoData = PACKET.Item(1)
         ElseIf (PACKET.Item(2)).StartsWith("ÿÿÿÿinfostringresponse") Then
-            rawName = PACKET.Item(2)
+            infoData = PACKET.Item(2)
         Else
             ' If neither packet matches, no server fields change and MyBase.GetVitals is not
             ' called.
@@ -558,7 +555,7 @@ Public NotInheritable Class HalfLifeProtocol : Inherits GameProtocol
 
         Dim lstRules() As String
         ' Skips the 22-character marker and the one character after it.
-        lstRules = Split(Mid(rawName, 24), "\")
+        lstRules = Split(Mid(infoData, 24), "\")
         Server.ServerName = FindKey(lstRules, "hostname")
         Server.Map = FindKey(lstRules, "map")
         Server.MaxPlayers = FindKey(lstRules, "max")
@@ -601,7 +598,7 @@ Public Class HaloProtocol : Inherits GameProtocol
     End Sub
 
     Protected Overrides Sub GetPlayers()
-        Dim lstID, counter As Integer
+        Dim idx, counter As Integer
         Dim wFriend As clsFriend
         Dim friendcount As Integer
         Dim bFriend As Boolean
@@ -610,21 +607,21 @@ Public Class HaloProtocol : Inherits GameProtocol
         Dim sScore As String
         Dim sClan As String
         Dim aPlayer As clsPlayer
-        Dim rawName As String
+        Dim playerData As String
 
         Server.PlayerList = New Collection
-        lstID = CInt(FindKey(Server.SettingList, "numplayers"))
+        idx = CInt(FindKey(Server.SettingList, "numplayers"))
 
         ' The player section is found by the character whose code equals the player count,
         ' followed by "player_". For example, 5 players gives ChrW(5) & "player_". numplayers
         ' comes from SettingList, so GetVitals must run first.
-        lstID = InStr(1, sOutString, ChrW(lstID) & "player_")
-        If lstID > 0 Then
-            rawName = Mid(sOutString, lstID)
+        idx = InStr(1, sOutString, ChrW(idx) & "player_")
+        If idx > 0 Then
+            playerData = Mid(sOutString, idx)
         End If
 
         Dim lstRules() As String
-        lstRules = Split(rawName, vbNullChar)
+        lstRules = Split(playerData, vbNullChar)
 
         Dim stopID As Integer
 
@@ -680,7 +677,7 @@ Public NotInheritable Class HaloProtocol2 : Inherits HaloProtocol
     End Sub
 
     Protected Overrides Sub GetPlayers()
-        Dim lstID, counter As Integer
+        Dim idx, counter As Integer
         Dim wFriend As clsFriend
         Dim friendcount As Integer
         Dim bFriend As Boolean
@@ -689,18 +686,18 @@ Public NotInheritable Class HaloProtocol2 : Inherits HaloProtocol
         Dim sScore As String
         Dim sClan As String
         Dim aPlayer As clsPlayer
-        Dim rawName As String
+        Dim playerData As String
 
         Server.PlayerList = New Collection
-        lstID = CInt(FindKey(Server.SettingList, "numplayers"))
+        idx = CInt(FindKey(Server.SettingList, "numplayers"))
 
-        lstID = InStr(1, sOutString, ChrW(lstID) & "player_")
-        If lstID > 0 Then
-            rawName = Mid(sOutString, lstID)
+        idx = InStr(1, sOutString, ChrW(idx) & "player_")
+        If idx > 0 Then
+            playerData = Mid(sOutString, idx)
         End If
 
         Dim lstRules() As String
-        lstRules = Split(rawName, vbNullChar)
+        lstRules = Split(playerData, vbNullChar)
 
         Dim stopID As Integer
 
@@ -764,7 +761,7 @@ Public NotInheritable Class FCProtocol : Inherits GameProtocol
         Dim sName, sTemp As String
         Dim sPing, sScore As String
         Dim aPlayer As clsPlayer
-        Dim bigAssString As String
+        Dim playerData As String
         Dim lstRules() As String
 
         Server.PlayerList = New Collection
@@ -772,11 +769,11 @@ Public NotInheritable Class FCProtocol : Inherits GameProtocol
         For i = 1 To PACKET.Count
             If Mid(PACKET.Item(i), 5, 1) = "P" Then
                 ' Player data starts at character 9 of the players reply.
-                bigAssString = Mid(PACKET.Item(i), 9)
+                playerData = Mid(PACKET.Item(i), 9)
                 Exit For
             End If
         Next
-        If Len(bigAssString) = 0 Then Exit Sub
+        If Len(playerData) = 0 Then Exit Sub
 
         'start playerdata stuff
         Dim b, c, d As Integer
@@ -787,11 +784,11 @@ Public NotInheritable Class FCProtocol : Inherits GameProtocol
         c = 1
         ' c marks the start of the current name. At a null outside a name, the text from c is
         ' taken as the name, and an empty one is skipped.
-        For d = 1 To bigAssString.Length
-            If Mid(bigAssString, d, 1) = vbNullChar Then
+        For d = 1 To playerData.Length
+            If Mid(playerData, d, 1) = vbNullChar Then
                 If Not inName Then
                     inName = True
-                    sName = Mid(bigAssString, c, d - c)
+                    sName = Mid(playerData, c, d - c)
                     If sName = "" Then
                         inName = False
                         Continue For
@@ -809,10 +806,10 @@ Public NotInheritable Class FCProtocol : Inherits GameProtocol
                 ' ping is at b+6, and the next name starts at b+14. For example, b = 20 gives the
                 ' score at 22, the ping at 26 and the next name at 34. The For step then resumes at
                 ' b+15.
-                b = InStr(d, bigAssString, vbNullChar)
+                b = InStr(d, playerData, vbNullChar)
 
-                sPing = Mid(bigAssString, (b + 6), 1)
-                sScore = Mid(bigAssString, (b + 2), 1)
+                sPing = Mid(playerData, (b + 6), 1)
+                sScore = Mid(playerData, (b + 2), 1)
                 If b > 0 Then
                     d = b + 14
                     c = d
