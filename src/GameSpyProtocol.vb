@@ -56,16 +56,16 @@ Public Class GameSpyProtocol : Inherits GameProtocol
     'elsewhere in game and protocol 2 are overriden
     Protected Overrides Function EnumPackets() As String
         Dim sKeyName As String, sKeyValue As String, bFoundOne As Boolean
-        Dim sBuffer As New System.Text.StringBuilder, pPackets As Int32
-        Dim idx, i As Int32, cMaxPacket As String, nPackets As Int32
+        Dim sBuffer As New System.Text.StringBuilder, nPacket As Int32
+        Dim idx, i As Int32, sPacket As String, nPackets As Int32
 
         If Not IsNothing(PACKET) Then
             For i = 1 To PACKET.Count
-                cMaxPacket = DirectCast(PACKET(i), String)
-                If InStr(cMaxPacket, "\final\\") > 0 Then
-                    idx = InStrRev(cMaxPacket, "\")
+                sPacket = DirectCast(PACKET(i), String)
+                If InStr(sPacket, "\final\\") > 0 Then
+                    idx = InStrRev(sPacket, "\")
                     If idx > 0 Then
-                        sKeyValue = cMaxPacket.Substring(idx)
+                        sKeyValue = sPacket.Substring(idx)
                         Exit For
                     End If
                 End If
@@ -80,12 +80,12 @@ Public Class GameSpyProtocol : Inherits GameProtocol
                 'package sanity test
                 If nPackets > PACKET.Count Then Return Nothing
                 'furball packets until we hit final packet
-                For pPackets = 1 To nPackets
+                For nPacket = 1 To nPackets
                     bFoundOne = False
                     For i = 1 To PACKET.Count
-                        cMaxPacket = DirectCast(PACKET(i), String)
-                        If cMaxPacket.EndsWith(sKeyName & "." & pPackets) Then
-                            sBuffer.Append(cMaxPacket, 1, InStrRev(cMaxPacket, "\") - 9)
+                        sPacket = DirectCast(PACKET(i), String)
+                        If sPacket.EndsWith(sKeyName & "." & nPacket) Then
+                            sBuffer.Append(sPacket, 1, InStrRev(sPacket, "\") - 9)
                             bFoundOne = True
                         End If
                     Next
@@ -158,17 +158,17 @@ Public NotInheritable Class GameSpyProtocol2 : Inherits GameSpyProtocol
 
     Protected Overloads Overrides Function EnumPackets() As String
         Dim sKeyName As String, sKeyValue As String, pidx As Int32, bFoundOne As Boolean
-        Dim sBuffer As New System.Text.StringBuilder, pPackets As Int32
-        Dim idx, i As Int32, cMaxPacket As String, nPackets As Int32
+        Dim sBuffer As New System.Text.StringBuilder, nPacket As Int32
+        Dim idx, i As Int32, sPacket As String, nPackets As Int32
 
 
         For i = 1 To PACKET.Count
-            cMaxPacket = DirectCast(PACKET(i), String)
-            If InStr(cMaxPacket, "\final\") > 0 Then
-                idx = InStr(cMaxPacket, "\queryid\")
-                pidx = InStr(idx + 10, cMaxPacket, "\")
+            sPacket = DirectCast(PACKET(i), String)
+            If InStr(sPacket, "\final\") > 0 Then
+                idx = InStr(sPacket, "\queryid\")
+                pidx = InStr(idx + 10, sPacket, "\")
                 If idx > 0 Then
-                    sKeyValue = Mid(cMaxPacket, idx + 9, pidx - idx - 9)
+                    sKeyValue = Mid(sPacket, idx + 9, pidx - idx - 9)
                     Exit For
                 End If
             End If
@@ -184,24 +184,24 @@ Public NotInheritable Class GameSpyProtocol2 : Inherits GameSpyProtocol
             'package sanity test
             If nPackets > PACKET.Count Then Exit Function
             'furball packets until we hit final packet
-            For pPackets = 1 To nPackets
+            For nPacket = 1 To nPackets
                 bFoundOne = False
                 For i = 1 To PACKET.Count
-                    cMaxPacket = DirectCast(PACKET(i), String)
+                    sPacket = DirectCast(PACKET(i), String)
                     'check for final packet
-                    If cMaxPacket.EndsWith("\final\") Then
+                    If sPacket.EndsWith("\final\") Then
                         'gspy2 gives us npacket.current\final\, ex. 3.3\final\
                         'so we have to account for that and increase the length of the search
-                        sKeyValue = sKeyName & "." & pPackets & "\final\"
-                        If cMaxPacket.EndsWith(sKeyValue) Then
+                        sKeyValue = sKeyName & "." & nPacket & "\final\"
+                        If sPacket.EndsWith(sKeyValue) Then
                             'up to the "\" before queryid, as for the other packets
-                            sBuffer.Append(cMaxPacket, 1, InStrRev(cMaxPacket, "\") - Len(sKeyValue) - 9)
+                            sBuffer.Append(sPacket, 1, InStrRev(sPacket, "\") - Len(sKeyValue) - 9)
                             bFoundOne = True
                         End If
                     Else
-                        sKeyValue = sKeyName & "." & pPackets
-                        If cMaxPacket.EndsWith(sKeyValue) Then
-                            sBuffer.Append(cMaxPacket, 1, InStrRev(cMaxPacket, "\") - 9)
+                        sKeyValue = sKeyName & "." & nPacket
+                        If sPacket.EndsWith(sKeyValue) Then
+                            sBuffer.Append(sPacket, 1, InStrRev(sPacket, "\") - 9)
                             bFoundOne = True
                         End If
                     End If
@@ -386,7 +386,7 @@ Public NotInheritable Class GameSpyProtocol4 : Inherits GameSpyProtocol
         ' gs4 is adds a layer of complexity because it sends data interleaved, some of it may be 100% before the start
         ' element.  I suspect this is spawned at a per/thread level, especially for the more recent release
         ' protocols.
-        Dim i As Int32, sSettings() As String, nPassi1 As Int32
+        Dim i As Int32, sSettings() As String, nHostPacket As Int32
         Dim idxEnd As Int32
 
         ' locate the hostname key block
@@ -394,24 +394,24 @@ Public NotInheritable Class GameSpyProtocol4 : Inherits GameSpyProtocol
         For i = 1 To PACKET.Count
             Threading.Thread.Sleep(0)
             If InStr(CStr(PACKET(i)), "hostname" & vbNullChar) > 0 Then
-                nPassi1 = i
+                nHostPacket = i
                 Exit For
             End If
         Next i
-        If nPassi1 = 0 Then Exit Sub
+        If nHostPacket = 0 Then Exit Sub
 
 
         If Server.Game.LaunchName = "vietcong2" Then
             'after we find hostname, it runs to the end of the packet
-            idxEnd = Len(PACKET(nPassi1))
+            idxEnd = Len(PACKET(nHostPacket))
         Else
             'to the end of the next name or 2 nulls
-            idxEnd = InStr(12, PACKET(nPassi1), vbNullChar & vbNullChar)
+            idxEnd = InStr(12, PACKET(nHostPacket), vbNullChar & vbNullChar)
         End If
 
         If idxEnd > 0 Then
             'split each packet into its distinct fields
-            sSettings = Split(Mid(PACKET(nPassi1), 12, idxEnd - 12), vbNullChar)
+            sSettings = Split(Mid(PACKET(nHostPacket), 12, idxEnd - 12), vbNullChar)
             Server.ServerName = FindKey(sSettings, "hostname", "", vbLf, True)
             Server.Map = FindKey(sSettings, "mapname", "", vbLf, True)
             'parse our info now
