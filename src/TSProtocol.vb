@@ -86,9 +86,9 @@ Public NotInheritable Class TSProtocol
     End Sub
 
     Private Sub TSPlayers(ByVal s As String)
-        Dim sPackets() As String
-        Dim pp() As String
-        Dim s2 As String
+        Dim sLines() As String
+        Dim sFields() As String
+        Dim sName As String
         Dim iFriends, i As Integer
         Dim f As clsFriend
         Dim isFriend As Boolean
@@ -99,20 +99,20 @@ Public NotInheritable Class TSProtocol
 
         Server.PlayerList = New Collection
 
-        sPackets = Split(s, vbCrLf)
+        sLines = Split(s, vbCrLf)
 
         'I don't think there's any need to check for a null playername.
         'I think it requires more processing, to be honest. No big deal
         'if I get a null player. It will just show/count a "null" player
         'and thendisconnect immediatly.
 
-        For i = 1 To UBound(sPackets)
-            pp = Split(sPackets(i), vbTab)
+        For i = 1 To UBound(sLines)
+            sFields = Split(sLines(i), vbTab)
 
             'Just so we don't pass any illegal queries to the server.
-            s2 = Replace(pp(14), """", "")
+            sName = Replace(sFields(14), """", "")
 
-            f = Me.IsFriend(s2)
+            f = Me.IsFriend(sName)
 
             If Not IsNothing(f) Then
                 iFriends = iFriends + 1
@@ -123,7 +123,7 @@ Public NotInheritable Class TSProtocol
 
             p = New clsPlayer( _
                 Server.PlayerList.Count + 1, _
-                s2, CInt(pp(7)), 0, isFriend, f)
+                sName, CInt(sFields(7)), 0, isFriend, f)
 
             'Send it!
             Server.PlayerList.Add(p)
@@ -138,21 +138,21 @@ Public NotInheritable Class TSProtocol
     End Sub
 
     Private Sub TSInfo(ByVal s As String)
-        Dim sPackets() As String
+        Dim sLines() As String
         Dim i As Integer
-        Dim PacketsZ() As String
-        Dim l1, i1 As Integer
+        Dim sSettings() As String
+        Dim iPos, i1 As Integer
 
         'Break apart the server info packet.
 
-        sPackets = Split(s, vbCrLf)
-        ReDim PacketsZ(sPackets.Length * 2)
+        sLines = Split(s, vbCrLf)
+        ReDim sSettings(sLines.Length * 2)
 
         i1 = 0
-        For i = 0 To UBound(sPackets) - 1
-            l1 = InStr(1, sPackets(i), "=")
-            PacketsZ(i1) = Mid(sPackets(i), 1, l1 - 1)
-            PacketsZ(i1 + 1) = Mid(sPackets(i), l1 + 1, 255)
+        For i = 0 To UBound(sLines) - 1
+            iPos = InStr(1, sLines(i), "=")
+            sSettings(i1) = Mid(sLines(i), 1, iPos - 1)
+            sSettings(i1 + 1) = Mid(sLines(i), iPos + 1, 255)
             i1 = i1 + 2
         Next
 
@@ -162,10 +162,10 @@ Public NotInheritable Class TSProtocol
 
         MyBase.GetVitals()
 
-        Server.SettingList = PacketsZ
+        Server.SettingList = sSettings
 
-        Server.ServerName = FindKey(PacketsZ, "server_name", "", vbLf, False)
-        Server.MaxPlayers = CInt(FindKey(PacketsZ, "server_maxusers", "0", vbLf, False))
+        Server.ServerName = FindKey(sSettings, "server_name", "", vbLf, False)
+        Server.MaxPlayers = CInt(FindKey(sSettings, "server_maxusers", "0", vbLf, False))
 
     End Sub
 

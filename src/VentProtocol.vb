@@ -81,7 +81,7 @@ Public NotInheritable Class VentProtocol
 
     Public Sub VentPlayers(ByVal s As String)
         Dim iPos1, iPos2 As Integer
-        Dim sPackets() As String
+        Dim sFields() As String
         Dim sLine As String
         Dim sPlayerName As String
         Dim iPlayerPing As Integer
@@ -99,11 +99,11 @@ Public NotInheritable Class VentProtocol
             If iPos2 > 0 Then
 
                 sLine = Trim(Mid(s, iPos1 + 6, iPos2 - (iPos1 + 6)))
-                sPackets = Split(sLine, ",")
+                sFields = Split(sLine, ",")
 
-                sPlayerName = Mid(sPackets(5), InStr(1, sPackets(5), "=") + 1)
+                sPlayerName = Mid(sFields(5), InStr(1, sFields(5), "=") + 1)
 
-                iPlayerPing = CInt(Mid(sPackets(3), InStr(1, sPackets(3), "=") + 1))
+                iPlayerPing = CInt(Mid(sFields(3), InStr(1, sFields(3), "=") + 1))
 
                 f = Me.IsFriend(sPlayerName)
 
