@@ -429,12 +429,10 @@ Public NotInheritable Class RVSProtocol : Inherits GameProtocol
     ''' when there is no space, so the whole string comes back.
     ''' </summary>
     Private Function RVSData(ByVal s As String) As String
-        Dim s2 As String
         Dim i As Integer
         i = InStr(1, s, " ")
         If i = -1 Then i = 1
-        s2 = Mid(s, i + 1)
-        Return s2
+        Return Mid(s, i + 1)
     End Function
 
     Private Sub GetSettings()

@@ -44,7 +44,6 @@ Public Class GameProtocol
         Dim b(4096) As Byte
         Dim i As Integer
         Dim QueryData() As Byte
-        Dim Data As String
         Dim s As Socket
         Dim to1 As Integer
         Dim start As Integer
@@ -52,15 +51,12 @@ Public Class GameProtocol
         Dim start2 As Integer
         Dim er As IPEndPoint
         Dim c As Integer
-        Dim ds As String
         PACKET = New Collection
         lPing = 9999
 
         If Not IsNumeric(Replace(Server.Address, ".", "")) Then
             Try
-                Dim _IPHost As IPHostEntry = Dns.Resolve(Server.Address)
-                Dim _ClientIP As IPAddress = _IPHost.AddressList(0)
-                er = New IPEndPoint(_ClientIP, RemotePort)
+                er = New IPEndPoint(Dns.Resolve(Server.Address).AddressList(0), RemotePort)
             Catch ex As Exception
                 Return False
             End Try
@@ -116,9 +112,7 @@ Public Class GameProtocol
                     s.Close()
                     Return False
                 End Try
-                Data = DecodeString(b)
-                ds = Data.Trim(vbNullChar)
-                PACKET.Add(ds)
+                PACKET.Add(DecodeString(b).Trim(vbNullChar))
             End If
 
             If Environment.TickCount - start > Settings.QueryTimeout Then

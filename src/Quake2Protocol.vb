@@ -2,9 +2,7 @@ Public Class Quake2Protocol : Inherits GameProtocol
 
     Public Sub New(ByVal s As clsServer)
         MyBase.New(s)
-        Dim sString As String
-        sString = ChrW(&HFF) & ChrW(&HFF) & ChrW(&HFF) & ChrW(&HFF) & "status" & vbLf
-        QueryString.Add(sString)
+        QueryString.Add(ChrW(&HFF) & ChrW(&HFF) & ChrW(&HFF) & ChrW(&HFF) & "status" & vbLf)
     End Sub
 
     Public NotOverridable Overrides Sub Query()

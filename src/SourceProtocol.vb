@@ -47,7 +47,6 @@ Public NotInheritable Class SourceProtocol
         Dim sPlayerScore As String
         Dim p As clsPlayer
         Dim s As clsStringProcessor
-        Dim oDiscard As Object
         Dim iPlayerCount As Integer
         Dim ii As Integer
         Dim f As clsFriend
@@ -79,9 +78,9 @@ Public NotInheritable Class SourceProtocol
         'It's just a zero byte.
 
 
-        oDiscard = s.ReadInt
+        s.ReadInt()
 
-        oDiscard = s.ReadByte
+        s.ReadByte()
 
         ' player count
         iPlayerCount = s.ReadByte
@@ -90,7 +89,7 @@ Public NotInheritable Class SourceProtocol
         For ii = 1 To iPlayerCount
             'course used to def player count
             'a int player index will start at 0. This should ALWAYS be zero anyway
-            oDiscard = s.ReadByte
+            s.ReadByte()
             'Hack in here for some weird bug in TFC where the first player data
             'byte is not sent, leaving only the index in the buffer, messing up
             'everything. We need to erase off length to spare the data.
@@ -105,7 +104,7 @@ Public NotInheritable Class SourceProtocol
             ' player "score" -- commonly the number of times a player has killed or been killed.
             sPlayerScore = CStr(s.ReadInt)
 
-            oDiscard = s.ReadInt
+            s.ReadInt()
 
             'The record holds no ping, so the player gets the ping of this reply.
             sPlayerPing = CStr(lPing)
@@ -129,7 +128,6 @@ Public NotInheritable Class SourceProtocol
     Protected Overrides Sub GetVitals()
 
         Dim sPacketProcess As String
-        Dim tt() As String
         Dim Pr1 As clsStringProcessor
         Dim i As Integer
 
@@ -166,12 +164,12 @@ Public NotInheritable Class SourceProtocol
         Pr1.ReadShort()
 
         ' number of players
-        Server.Players = CInt(Pr1.ReadByte())
+        Server.Players = Pr1.ReadByte()
 
         ' number of bots, ignore for now
         Pr1.ReadByte()
 
-        Server.MaxPlayers = CInt(Pr1.ReadByte())
+        Server.MaxPlayers = Pr1.ReadByte()
 
         ' At this point in the packet, theoretically we'd expect a few more bytes, but
         ' these vary across the different games running on the HL engine (e.g., TFC,
@@ -189,9 +187,7 @@ Public NotInheritable Class SourceProtocol
         Next
 
         'The rules packet is split on null characters.
-        tt = Split(Mid(sPacketProcess, 8), vbNullChar)
-
-        Server.SettingList = tt
+        Server.SettingList = Split(Mid(sPacketProcess, 8), vbNullChar)
         Server.LastRefresh = Now
 
         MyBase.GetVitals()

@@ -73,7 +73,6 @@ Public NotInheritable Class SteamProtocol
         Dim sPlayerName, sPlayerPing As String
         Dim p As clsPlayer
         Dim sPacketProcess As String
-        Dim sPacketName As String
         Dim Pr As clsStringProcessor
         Dim count As Integer
         Dim f As clsFriend
@@ -101,7 +100,7 @@ Public NotInheritable Class SteamProtocol
 
         Do While Not Pr.EOF
             System.Threading.Thread.Sleep(0)
-            sPacketName = CStr(Pr.ReadByte)
+            Pr.ReadByte()
 
             sPlayerName = Pr.ReadString
 
@@ -154,7 +153,6 @@ Public NotInheritable Class SteamProtocol
 
         'First, find the game data packet.
 
-        Dim data() As String
         Dim sPacketProcess As String
         Dim Pr1 As clsStringProcessor
 
@@ -177,20 +175,19 @@ Public NotInheritable Class SteamProtocol
 
 
         'Steam only returns the mapname, not the pathname
-        Server.ServerName = (Pr1.ReadString)
-        Server.Map = CStr(Pr1.ReadString)
+        Server.ServerName = Pr1.ReadString
+        Server.Map = Pr1.ReadString
 
         '=========goodies below here
         Pr1.ReadString()
         Pr1.ReadString()
         Pr1.ReadShort()
 
-        Server.Players = CInt(Pr1.ReadByte())
-        Server.MaxPlayers = CInt(Pr1.ReadByte())
+        Server.Players = Pr1.ReadByte()
+        Server.MaxPlayers = Pr1.ReadByte()
 
         'Bots and player infos is in the Info2 packet.
-        data = New String(2) {}
-        Server.SettingList = data
+        Server.SettingList = New String(2) {}
 
         MyBase.GetVitals()
     End Sub

@@ -66,15 +66,13 @@ Public NotInheritable Class VentProtocol
 
     Private Function GetVentData(ByVal key As String, ByVal data As String) As String
         Dim iPos1, iPos2 As Integer
-        Dim sLine As String
 
         iPos1 = InStr(1, data, key)
 
         If iPos1 > 0 Then
             iPos2 = InStr(iPos1 + 1, data, vbCrLf)
             If iPos2 > 0 Then
-                sLine = Trim(Mid(data, iPos1 + Len(key) + 1, iPos2 - (iPos1 + Len(key) + 1)))
-                Return sLine
+                Return Trim(Mid(data, iPos1 + Len(key) + 1, iPos2 - (iPos1 + Len(key) + 1)))
             End If
         End If
     End Function
