@@ -51,7 +51,7 @@ Public NotInheritable Class Doom3Protocol : Inherits GameProtocol
         Dim friendcount As Integer
         Dim bFriend As Boolean
         Dim playercount As Integer
-        Dim sName, sPing, sClan As String
+        Dim sName, sPing As String
         Dim aPlayer As clsPlayer
 
         Dim playerData As String
@@ -287,8 +287,7 @@ Public NotInheritable Class MOHProtocol : Inherits GameProtocol
         Dim wFriend As clsFriend
         Dim friendcount As Integer
         Dim bFriend As Boolean
-        Dim playercount As Integer
-        Dim sName, sPing, sClan As String
+        Dim sName, sPing As String
         Dim aPlayer As clsPlayer
 
         Server.PlayerList = New Collection
@@ -377,8 +376,7 @@ Public NotInheritable Class RVSProtocol : Inherits GameProtocol
         Dim wFriend As clsFriend
         Dim friendcount As Integer
         Dim bFriend As Boolean
-        Dim playercount As Integer
-        Dim sName, sTemp As String
+        Dim sName As String
         Dim sPing, sScore As String
         Dim aPlayer As clsPlayer
         Dim temp() As String
@@ -483,17 +481,14 @@ Public NotInheritable Class HalfLifeProtocol : Inherits GameProtocol
     End Sub
 
     Protected Overrides Sub GetPlayers()
-        Dim lstID As Integer
         Dim wFriend As clsFriend
         Dim friendcount As Integer
         Dim bFriend As Boolean
-        Dim playercount As Integer
-        Dim sName, sTemp As String
+        Dim sName As String
         Dim sPing, sScore As String
         Dim aPlayer As clsPlayer
 
         Server.PlayerList = New Collection
-        Dim bigAssString As String
         Dim playerData As String
         If Left(PACKET.Item(1), 10).StartsWith("ÿÿÿÿD") Then
             playerData = PACKET.Item(1)
@@ -600,10 +595,8 @@ Public Class HaloProtocol : Inherits GameProtocol
         Dim wFriend As clsFriend
         Dim friendcount As Integer
         Dim bFriend As Boolean
-        Dim playercount As Integer
         Dim sName As String
         Dim sScore As String
-        Dim sClan As String
         Dim aPlayer As clsPlayer
         Dim playerData As String
 
@@ -679,10 +672,8 @@ Public NotInheritable Class HaloProtocol2 : Inherits HaloProtocol
         Dim wFriend As clsFriend
         Dim friendcount As Integer
         Dim bFriend As Boolean
-        Dim playercount As Integer
         Dim sName As String
         Dim sScore As String
-        Dim sClan As String
         Dim aPlayer As clsPlayer
         Dim playerData As String
 
@@ -751,16 +742,13 @@ Public NotInheritable Class FCProtocol : Inherits GameProtocol
 
     Protected Overrides Sub GetPlayers()
         Dim i As Integer
-        Dim lstID As Integer
         Dim wFriend As clsFriend
         Dim friendcount As Integer
         Dim bFriend As Boolean
-        Dim playercount As Integer
-        Dim sName, sTemp As String
+        Dim sName As String
         Dim sPing, sScore As String
         Dim aPlayer As clsPlayer
         Dim playerData As String
-        Dim lstRules() As String
 
         Server.PlayerList = New Collection
         'use players response next

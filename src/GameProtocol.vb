@@ -45,7 +45,6 @@ Public Class GameProtocol
         Dim i As Integer
         Dim QueryData() As Byte
         Dim s As Socket
-        Dim to1 As Integer
         Dim start As Integer
         Dim Timeout As Boolean = False
         Dim start2 As Integer

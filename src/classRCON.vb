@@ -82,7 +82,6 @@ Public Class classRCON
         Try
             Dim RequestID() As Byte
             Dim PacketLength() As Byte
-            Dim ServerDataExecCommand() As Byte = {0}
 
             _RCON_RequestID = _RCON_RequestID + 1
             RequestID = BitConverter.GetBytes(_RCON_RequestID)
