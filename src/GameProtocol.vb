@@ -82,7 +82,7 @@ Public Class GameProtocol
         For i = 1 To QueryString.Count
             QueryData = EncodeString(QueryString.Item(i))
             Try
-                s.Send(QueryData, QueryData.Length, 0)
+                s.Send(QueryData, QueryData.Length, SocketFlags.None)
             Catch
                 s.Close()
                 Return False
@@ -106,7 +106,7 @@ Public Class GameProtocol
                 End If
                 Array.Clear(b, 0, b.Length)
                 Try
-                    s.Receive(b, b.Length, 0)
+                    s.Receive(b, b.Length, SocketFlags.None)
                 Catch
                     s.Close()
                     Return False

@@ -8,11 +8,11 @@ Public Class GameSpyProtocol : Inherits GameProtocol
         'and one for newer servers.  
         'first add our sendstring
         If s.Game.LaunchName = "bf2" Then
-            QueryString.Add(ChrW(&HFE) & ChrW(&HFD) & ChrW(0) & ChrW(0) & ChrW(0) & ChrW(0) & ChrW(0) & ChrW(&HFF) & ChrW(&HFF) & ChrW(0) & ChrW(1), , , )
+            QueryString.Add(ChrW(&HFE) & ChrW(&HFD) & ChrW(0) & ChrW(0) & ChrW(0) & ChrW(0) & ChrW(0) & ChrW(&HFF) & ChrW(&HFF) & ChrW(0) & ChrW(1))
         ElseIf s.Game.LaunchName = "vietcong2" Then
-            QueryString.Add("\basic\\info\\rules\\players\", , , )
+            QueryString.Add("\basic\\info\\rules\\players\")
         Else
-            QueryString.Add("\status\" & vbCrLf, , , )
+            QueryString.Add("\status\" & vbCrLf)
         End If
 
         'then set the remoteport
