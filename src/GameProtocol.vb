@@ -47,20 +47,20 @@ Public Class GameProtocol
         Dim s As Socket
         Dim start As Integer
         Dim Timeout As Boolean = False
-        Dim start2 As Integer
-        Dim er As IPEndPoint
-        Dim c As Integer
+        Dim connectStart As Integer
+        Dim remote As IPEndPoint
+        Dim passes As Integer
         PACKET = New Collection
         lPing = 9999
 
         If Not IsNumeric(Replace(Server.Address, ".", "")) Then
             Try
-                er = New IPEndPoint(Dns.Resolve(Server.Address).AddressList(0), RemotePort)
+                remote = New IPEndPoint(Dns.Resolve(Server.Address).AddressList(0), RemotePort)
             Catch ex As Exception
                 Return False
             End Try
         Else
-            er = New IPEndPoint(IPAddress.Parse(Server.Address), RemotePort)
+            remote = New IPEndPoint(IPAddress.Parse(Server.Address), RemotePort)
         End If
 
         If Server.Game.Engine = clsGame.EnumEngine.TeamSpeak Then
@@ -68,11 +68,11 @@ Public Class GameProtocol
         Else
             s = New Socket(AddressFamily.InterNetwork, SocketType.Dgram, ProtocolType.Udp)
         End If
-        start2 = Environment.TickCount
+        connectStart = Environment.TickCount
         Try
-            s.Connect(er)
+            s.Connect(remote)
             If Server.Game.Engine = clsGame.EnumEngine.TeamSpeak Then
-                lPing = Environment.TickCount - start2
+                lPing = Environment.TickCount - connectStart
             End If
         Catch ex As Exception
             s.Close()
@@ -99,7 +99,7 @@ Public Class GameProtocol
 
         'Loop if there is still data
         Do
-            c = c + 1
+            passes = passes + 1
             If s.Available > 0 Then
                 If lPing = 9999 Then
                     lPing = Environment.TickCount - start
@@ -119,7 +119,7 @@ Public Class GameProtocol
                 Exit Do
             End If
             Threading.Thread.Sleep(5)
-        Loop Until ((PACKET.Count > 0) And (s.Available = 0) And (c > QueueSize))
+        Loop Until ((PACKET.Count > 0) And (s.Available = 0) And (passes > QueueSize))
         Try
             s.Shutdown(SocketShutdown.Both)
             s.Close()

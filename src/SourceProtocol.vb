@@ -99,7 +99,7 @@ Public NotInheritable Class SourceProtocol
             End If
 
             ' player name. (this reads from the null-terminated string beginning at m_idx.)
-            sPlayerName = StringHack(s.ReadString)
+            sPlayerName = TrimAtNull(s.ReadString)
 
             ' player "score" -- commonly the number of times a player has killed or been killed.
             sPlayerScore = CStr(s.ReadInt)
@@ -149,10 +149,10 @@ Public NotInheritable Class SourceProtocol
         Pr1.ReadByte()
 
         ' hostname. (this reads from the null-terminated string beginning at m_idx.)
-        Server.ServerName = StringHack(Pr1.ReadString)
+        Server.ServerName = TrimAtNull(Pr1.ReadString)
 
         ' map loaded. (also a null-terminated string.)
-        Server.Map = StringHack(Pr1.ReadString)
+        Server.Map = TrimAtNull(Pr1.ReadString)
 
         ' gamefolder, not needed now
         Pr1.ReadString()
@@ -195,7 +195,7 @@ Public NotInheritable Class SourceProtocol
 
     'This is my attempt at hacking myself around
     'all those eneding slashes.
-    Private Function StringHack(ByVal s As String) As String
+    Private Function TrimAtNull(ByVal s As String) As String
         Dim p2 As Integer
 
         p2 = InStr(1, s, vbNullChar)

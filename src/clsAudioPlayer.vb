@@ -9,7 +9,7 @@ Public NotInheritable Class clsAudioPlayer
     End Sub
     Public Sub CheckQueue()
         Dim FILE As String
-        Dim sngl As Boolean
+        Dim bSkip As Boolean
         Do
             If colQueue.Count > 0 Then
                 FILE = colQueue.Dequeue
@@ -17,16 +17,16 @@ Public NotInheritable Class clsAudioPlayer
 
                 If FILE.Equals(LastFile) Then
                     If Environment.TickCount < (LastPlayed + 10000) Then
-                        sngl = True
+                        bSkip = True
                     End If
                 End If
 
-                If Not sngl Then
+                If Not bSkip Then
                     If IO.File.Exists(FILE) Then
                         PlaySoundW(FILE)
                     End If
                 End If
-                sngl = False
+                bSkip = False
                 LastFile = FILE
                 LastPlayed = Environment.TickCount
                 Threading.Thread.Sleep(200)
