@@ -14,7 +14,7 @@ Public NotInheritable Class VentProtocol
             End If
 
             Dim p As Process
-            Dim sExec As String
+            Dim sOutput As String
             Dim iTicks As Integer
             Dim sVentPass As String
 
@@ -34,7 +34,7 @@ Public NotInheritable Class VentProtocol
 
             p.Start()
             ' Read before the wait: a child whose output fills the pipe waits for the reader.
-            sExec = p.StandardOutput.ReadToEnd
+            sOutput = p.StandardOutput.ReadToEnd
             p.WaitForExit()
 
             lPing = Environment.TickCount - iTicks
@@ -42,7 +42,7 @@ Public NotInheritable Class VentProtocol
             p.Close()
             p.Dispose()
 
-            If Left(sExec, 5) = "ERROR" Or sExec = "" Then
+            If Left(sOutput, 5) = "ERROR" Or sOutput = "" Then
                 RaiseTimeout()
                 Exit Sub
             End If
@@ -51,13 +51,13 @@ Public NotInheritable Class VentProtocol
             MyBase.GetVitals()
             WriteLog()
 
-            Server.ServerName = GetVentData("NAME", sExec)
-            Server.MaxPlayers = CInt(GetVentData("MAXCLIENTS", sExec))
-            Server.Players = CInt(GetVentData("CLIENTCOUNT", sExec))
+            Server.ServerName = GetVentData("NAME", sOutput)
+            Server.MaxPlayers = CInt(GetVentData("MAXCLIENTS", sOutput))
+            Server.Players = CInt(GetVentData("CLIENTCOUNT", sOutput))
             Server.Ping = lPing
             Server.SettingList = Nothing
 
-            VentPlayers(sExec)
+            VentPlayers(sOutput)
 
             RaiseUpdate()
 
