@@ -485,7 +485,7 @@ Public NotInheritable Class HalfLifeProtocol : Inherits GameProtocol
         Dim friendcount As Integer
         Dim bFriend As Boolean
         Dim sName As String
-        Dim sPing, sScore As String
+        Dim sScore As String
         Dim aPlayer As clsPlayer
 
         Server.PlayerList = New Collection
@@ -510,8 +510,6 @@ Public NotInheritable Class HalfLifeProtocol : Inherits GameProtocol
         While lastPos > 0
             sName = Mid(playerData, recordStart + 1, (lastPos - recordStart - 1))
             sScore = AscW(Mid(playerData, lastPos + 1, 1))
-            ' The record holds no ping, so the player gets the ping of this reply.
-            sPing = lPing
 
             recordStart = lastPos + 9
             lastPos = InStr(recordStart, playerData, vbNullChar)
@@ -524,8 +522,9 @@ Public NotInheritable Class HalfLifeProtocol : Inherits GameProtocol
                 bFriend = False
             End If
 
-            If CInt(sPing) > 0 Or Not Server.NoBots Then
-                aPlayer = New clsPlayer(Server.PlayerList.Count + 1, sName, sPing, sScore, bFriend, wFriend)
+            ' The record holds no ping, so the player gets the ping of this reply.
+            If lPing > 0 Or Not Server.NoBots Then
+                aPlayer = New clsPlayer(Server.PlayerList.Count + 1, sName, lPing, sScore, bFriend, wFriend)
                 Server.PlayerList.Add(aPlayer)
             End If
         End While

@@ -43,7 +43,6 @@ Public NotInheritable Class SourceProtocol
 
         Dim sPlayerName As String
         Dim sPacketProcess As String
-        Dim sPlayerPing As String
         Dim sPlayerScore As String
         Dim p As clsPlayer
         Dim s As clsStringProcessor
@@ -106,9 +105,6 @@ Public NotInheritable Class SourceProtocol
 
             s.ReadInt()
 
-            'The record holds no ping, so the player gets the ping of this reply.
-            sPlayerPing = CStr(lPing)
-
             f = Me.IsFriend(sPlayerName)
             If Not IsNothing(f) Then
                 iFriends = iFriends + 1
@@ -117,7 +113,8 @@ Public NotInheritable Class SourceProtocol
                 isFriend = False
             End If
 
-            p = New clsPlayer(Server.PlayerList.Count + 1, sPlayerName, CInt(sPlayerPing), CInt(sPlayerScore), isFriend, f)
+            'The record holds no ping, so the player gets the ping of this reply.
+            p = New clsPlayer(Server.PlayerList.Count + 1, sPlayerName, lPing, CInt(sPlayerScore), isFriend, f)
             Server.PlayerList.Add(p)
         Next
         Server.Players = Server.PlayerList.Count

@@ -70,7 +70,7 @@ Public NotInheritable Class SteamProtocol
 
     Protected Overrides Sub GetPlayers()
 
-        Dim sPlayerName, sPlayerPing As String
+        Dim sPlayerName As String
         Dim p As clsPlayer
         Dim sPacketProcess As String
         Dim Pr As clsStringProcessor
@@ -122,9 +122,6 @@ Public NotInheritable Class SteamProtocol
 
             Pr.IndexAdd()
 
-            'The record holds no ping, so the player gets the ping of this reply.
-            sPlayerPing = CStr(lPing)
-
             f = Me.IsFriend(sPlayerName)
 
             If Not IsNothing(f) Then
@@ -135,9 +132,10 @@ Public NotInheritable Class SteamProtocol
             End If
 
             'No need to add bots...Should slow things down a little
+            'The record holds no ping, so the player gets the ping of this reply.
 
-            If (CInt(sPlayerPing) > 0) Or Server.NoBots = False Then
-                p = New clsPlayer(Server.PlayerList.Count + 1, sPlayerName, CInt(sPlayerPing), CInt(sPlayerScore), isFriend, f)
+            If (lPing > 0) Or Server.NoBots = False Then
+                p = New clsPlayer(Server.PlayerList.Count + 1, sPlayerName, lPing, CInt(sPlayerScore), isFriend, f)
                 Server.PlayerList.Add(p)
             End If
 
